@@ -859,9 +859,9 @@ namespace IrAPI_CSharpWPFDemo
 
         private void btnEmitIRCmd_Click(object sender, RoutedEventArgs e)
         {
-            // The command number is the selected index + 1, and the output mask is taken from
-            // IROutputChArr by index.
-            int retCode = IR_API_Class.IR_EmitIrSignal(_comPortNo, _mbID, (UInt16)(cboIRCmdNo.SelectedIndex + 1), IROutputChArr[cboIROutputCh2.SelectedIndex]);
+            // The command number is the selected index + 1, and so is the output channel value:
+            // "1", "2" and "1 + 2" send 1, 2 and 3.
+            int retCode = IR_API_Class.IR_EmitIrSignal(_comPortNo, _mbID, (UInt16)(cboIRCmdNo.SelectedIndex + 1), (byte)(cboIROutputCh2.SelectedIndex + 1));
         }
 
         private void btnGetIRCmdSummary_Click(object sender, RoutedEventArgs e)

@@ -782,7 +782,7 @@ namespace IrAPI_CSharpWPFDemo
         {
             int rtn = IR_API_Class.IR_MTCP_RunCommand(socketHandle, (ushort)(cboIrCmdNameArr.SelectedIndex + 1), IROutputChArr[cboIROutputCh.SelectedIndex]);
 
-            if (rtn != 0) MessageBox.Show("Error in calling IR_MTCP_GetIRCmdAfterLearn()", "Error");
+            if (rtn != 0) MessageBox.Show("Error in calling IR_MTCP_RunCommand()", "Error");
         }
 
         private void btnClearOneIRDataInLib_Click(object sender, RoutedEventArgs e)

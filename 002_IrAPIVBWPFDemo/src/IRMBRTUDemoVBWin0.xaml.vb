@@ -1061,9 +1061,9 @@ Partial Public Class IRMBRTUDemoVBWin0
     Private Sub btnEmitIRCmd_Click(sender As Object, e As RoutedEventArgs)
         Dim ret As Integer
 
-        ' The command number is the combo index + 1; the channel comes from IROutputChArr at the
-        ' index of cboIROutputCh2.
-        ret = IR_API_Class.IR_EmitIrSignal(_comPortNo, _mbID, CType(cboIRCmdNo.SelectedIndex + 1, UShort), IROutputChArr(cboIROutputCh2.SelectedIndex))
+        ' The command number is the combo index + 1, and so is the channel value of cboIROutputCh2:
+        ' "1", "2" and "1 + 2" send 1, 2 and 3.
+        ret = IR_API_Class.IR_EmitIrSignal(_comPortNo, _mbID, CType(cboIRCmdNo.SelectedIndex + 1, UShort), CByte(cboIROutputCh2.SelectedIndex + 1))
     End Sub
 
 

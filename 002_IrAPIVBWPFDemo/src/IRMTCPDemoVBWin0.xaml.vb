@@ -801,7 +801,7 @@ Partial Public Class IRMTCPDemoVBWin0
         Dim retCode As Integer = 0
         retCode = IR_MTCP_RunCommand(socketHandle, cboIrCmdNameArr.SelectedIndex + 1, Me.IROutputChArr(cboIROutputCh.SelectedIndex))
         If retCode <> 0 Then
-            MessageBox.Show("Error in calling IR_MTCP_GetIRCmdAfterLearn()", "Error")
+            MessageBox.Show("Error in calling IR_MTCP_RunCommand()", "Error")
         End If
 
     End Sub

@@ -718,7 +718,7 @@ Partial Public Class IRMUDPDemoVBWin0
         ' Sends the selected command number on the channel mapped through IROutputChArr.
         rtn = IR_API_Class.IR_MUDP_RunCommand(socketHandle, cboIrCmdNameArr.SelectedIndex() + 1, IROutputChArr(cboIROutputCh.SelectedIndex()))
         If rtn <> 0 Then
-            MessageBox.Show("Error in calling IR_MUDP_GetIRCmdAfterLearn()", "Error")
+            MessageBox.Show("Error in calling IR_MUDP_RunCommand()", "Error")
         End If
     End Sub
 
