@@ -111,7 +111,7 @@ namespace IRAPI_Ns
         {
             lock (Sync)
             {
-                if (data == null || len < 2 || len > SummaryWords || len > data.Length || data[0] > MaxDevices || data[1] > MaxCmd)
+                if (data == null || len < 2 || len > SummaryWords || len > data.Length || !IsSummaryCounts(data))
                     return ERR_INVALID_PARAM;
                 summary = new ushort[SummaryWords];
                 Array.Copy(data, summary, len);
@@ -215,7 +215,7 @@ namespace IRAPI_Ns
                                 if (len > 0) blocks[b][n] = r.ReadBytes(len);
                                 if (len > 0 && blocks[b][n].Length != len) return ERR_FILE_FORMAT;
                             }
-                        if (r.BaseStream.Position != r.BaseStream.Length || words[0] > MaxDevices || words[1] > MaxCmd) return ERR_FILE_FORMAT;
+                        if (r.BaseStream.Position != r.BaseStream.Length || !IsSummaryCounts(words)) return ERR_FILE_FORMAT;
                         summary = words;
                         devNames = blocks[0];
                         cmdNames = blocks[1];
@@ -290,10 +290,7 @@ namespace IRAPI_Ns
             {
                 if (!IsComPort(port)) return ERR_NO_SUCH_PORT;
                 if (ports[port].Open) return ERR_PORT_IN_USE;
-                if (baudIndex < (byte)FRAME.BAUDRATE_INDEX.BRATE_9600 || baudIndex > (byte)FRAME.BAUDRATE_INDEX.BRATE_115200
-                    || dataBits < 7 || dataBits > 8 || parity > (byte)FRAME.PARITY_DEF.PARITY_EVEN
-                    || stopBits < (byte)FRAME.STOPBITS_INDEX.STOPBITS_1 || stopBits > (byte)FRAME.STOPBITS_INDEX.STOPBITS_2)
-                    return ERR_INVALID_PARAM;
+                if (!IsFrame(baudIndex, dataBits, parity, stopBits)) return ERR_INVALID_PARAM;
                 ComPort p = ports[port];
                 p.Baud = baudIndex;
                 p.Data = dataBits;
@@ -337,10 +334,7 @@ namespace IRAPI_Ns
             {
                 int rc = ReachRtu(port, id, out IrModuleStandIn m);
                 if (rc != OK) return rc;
-                if (set.ucBaudrateIndex < (byte)FRAME.BAUDRATE_INDEX.BRATE_9600 || set.ucBaudrateIndex > (byte)FRAME.BAUDRATE_INDEX.BRATE_115200
-                    || set.ucData < 7 || set.ucData > 8 || set.ucParity > (byte)FRAME.PARITY_DEF.PARITY_EVEN
-                    || set.ucStop < (byte)FRAME.STOPBITS_INDEX.STOPBITS_1 || set.ucStop > (byte)FRAME.STOPBITS_INDEX.STOPBITS_2 || !IsNetID(set.ucNetID))
-                    return ERR_INVALID_PARAM;
+                if (!IsFrame(set.ucBaudrateIndex, set.ucData, set.ucParity, set.ucStop) || !IsNetID(set.ucNetID)) return ERR_INVALID_PARAM;
                 m.Rtu = set;
                 return OK;
             }
@@ -752,6 +746,15 @@ namespace IRAPI_Ns
         static bool IsComPort(byte port) => port >= 1 && port <= MaxComPort;
 
         static bool IsNetID(byte netID) => netID >= 1 && netID <= 247;
+
+        /// <summary>Serial settings the module supports: baud index 6..10, 7 or 8 data bits, parity 0..2, 1 or 2 stop bits.</summary>
+        static bool IsFrame(byte baudIndex, byte dataBits, byte parity, byte stopBits) =>
+            baudIndex >= (byte)FRAME.BAUDRATE_INDEX.BRATE_9600 && baudIndex <= (byte)FRAME.BAUDRATE_INDEX.BRATE_115200
+            && dataBits >= 7 && dataBits <= 8 && parity <= (byte)FRAME.PARITY_DEF.PARITY_EVEN
+            && stopBits >= (byte)FRAME.STOPBITS_INDEX.STOPBITS_1 && stopBits <= (byte)FRAME.STOPBITS_INDEX.STOPBITS_2;
+
+        /// <summary>Summary words [0] (devices) and [1] (total commands) within what the buffer holds.</summary>
+        static bool IsSummaryCounts(ushort[] words) => words[0] <= MaxDevices && words[1] <= MaxCmd;
 
         static int NewSocket(IrSocket s)
         {
