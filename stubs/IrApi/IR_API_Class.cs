@@ -250,16 +250,24 @@ namespace IRAPI_Ns
                 byte[] text = Encoding.ASCII.GetBytes(nics[index].Value);
                 descLen = Math.Min(text.Length, descBufLen);
                 Array.Copy(text, desc, descLen);
+                if (descLen < descBufLen) desc[descLen] = 0;
                 ip = nics[index].Key;
                 return OK;
             }
         }
 
-        /// <summary>Listens timeoutMs for replies; the stand-in module answers any search.</summary>
+        /// <summary>Listens timeoutMs for replies; the stand-in module answers a search from one of
+        /// this machine's NICs, and a search from any other address finds no module.</summary>
         public static int IR_EthSearchModules(uint nicIP, ref byte count, uint timeoutMs)
         {
             lock (Sync)
             {
+                if (!IsLocalAddress(nicIP))
+                {
+                    found = new List<SearchRespEth>();
+                    count = 0;
+                    return ERR_NO_SUCH_NIC;
+                }
                 Thread.Sleep((int)Math.Min(timeoutMs, int.MaxValue));
                 found = new List<SearchRespEth> { ethModule.SearchReply() };
                 count = (byte)found.Count;
