@@ -43,7 +43,6 @@ Partial Public Class IRMBRTUDemoVBWin0
 
     Private thDwLDIR As Object
     Private thLDIR As Object
-    Private ii As Object
 
 
     Private Sub Window_Loaded(sender As Object, e As RoutedEventArgs)
@@ -505,7 +504,7 @@ Partial Public Class IRMBRTUDemoVBWin0
                 _stopbitsIndex = 1
         End Select
 
-        _mbID = Byte.Parse(cboMBNetID2_GS.Text)
+        Dim newID As Byte = Byte.Parse(cboMBNetID2_GS.Text)
 
         With stBaseSetParams
             .ucBaudrateIndex = _baudRateIndex
@@ -515,7 +514,7 @@ Partial Public Class IRMBRTUDemoVBWin0
             ' UShort.Parse throws on empty, non-numeric or out-of-range text (above 65535), so the
             ' set call is then not reached.
             .usGapTime = UShort.Parse(txtGapTime.Text)
-            .ucNetID = _mbID
+            .ucNetID = newID
             .usMBRespDlyT = UShort.Parse(txtMBRespDelayTime.Text)
         End With
 
@@ -526,6 +525,7 @@ Partial Public Class IRMBRTUDemoVBWin0
         txtSetBasicSet.Text = ret.ToString
 
         If ret = 0 Then
+            _mbID = newID
             MessageBox.Show("Set OK!" & vbCrLf & "Please close COM, select new settings, " & vbCrLf & " and open COM in new Settings!!!", "OK")
         Else
             MessageBox.Show("Set error", "Error")
@@ -719,9 +719,9 @@ Partial Public Class IRMBRTUDemoVBWin0
         End If
 
         Qty0 = Qty0 + Qty
-        ' A device is counted only when its quantity is above zero, so a zero box in the middle is
-        ' skipped rather than ending the count.
-        devQty = devQty + If(Qty > 0, 1, 0)
+        ' The summary is positional, so the device count is the last box above zero, and a zero
+        ' box in the middle still counts as a device.
+        If Qty > 0 Then devQty = 1
 
 
         If txtIRCmdQtyDevice2 Is Nothing Then
@@ -735,7 +735,7 @@ Partial Public Class IRMBRTUDemoVBWin0
         End If
 
         Qty0 = Qty0 + Qty
-        devQty = devQty + If(Qty > 0, 1, 0)
+        If Qty > 0 Then devQty = 2
 
         If txtIRCmdQtyDevice3 Is Nothing Then
             Qty = 0
@@ -748,7 +748,7 @@ Partial Public Class IRMBRTUDemoVBWin0
         End If
 
         Qty0 = Qty0 + Qty
-        devQty = devQty + If(Qty > 0, 1, 0)
+        If Qty > 0 Then devQty = 3
 
         If txtIRCmdQtyDevice4 Is Nothing Then
             Qty = 0
@@ -761,7 +761,7 @@ Partial Public Class IRMBRTUDemoVBWin0
         End If
 
         Qty0 = Qty0 + Qty
-        devQty = devQty + If(Qty > 0, 1, 0)
+        If Qty > 0 Then devQty = 4
 
         If txtIRCmdQtyDevice5 Is Nothing Then
             Qty = 0
@@ -774,7 +774,7 @@ Partial Public Class IRMBRTUDemoVBWin0
         End If
 
         Qty0 = Qty0 + Qty
-        devQty = devQty + If(Qty > 0, 1, 0)
+        If Qty > 0 Then devQty = 5
 
         If txtIRCmdQtyDevice6 Is Nothing Then
             Qty = 0
@@ -787,7 +787,7 @@ Partial Public Class IRMBRTUDemoVBWin0
         End If
 
         Qty0 = Qty0 + Qty
-        devQty = devQty + If(Qty > 0, 1, 0)
+        If Qty > 0 Then devQty = 6
 
         If txtIRCmdQtyDevice7 Is Nothing Then
             Qty = 0
@@ -800,7 +800,7 @@ Partial Public Class IRMBRTUDemoVBWin0
         End If
 
         Qty0 = Qty0 + Qty
-        devQty = devQty + If(Qty > 0, 1, 0)
+        If Qty > 0 Then devQty = 7
 
         If txtIRCmdQtyDevice8 Is Nothing Then
             Qty = 0
@@ -813,7 +813,7 @@ Partial Public Class IRMBRTUDemoVBWin0
         End If
 
         Qty0 = Qty0 + Qty
-        devQty = devQty + If(Qty > 0, 1, 0)
+        If Qty > 0 Then devQty = 8
 
         If txtIRCmdQtyDevice9 Is Nothing Then
             Qty = 0
@@ -826,7 +826,7 @@ Partial Public Class IRMBRTUDemoVBWin0
         End If
 
         Qty0 = Qty0 + Qty
-        devQty = devQty + If(Qty > 0, 1, 0)
+        If Qty > 0 Then devQty = 9
 
         If txtIRCmdQtyDevice10 Is Nothing Then
             Qty = 0
@@ -839,7 +839,7 @@ Partial Public Class IRMBRTUDemoVBWin0
         End If
 
         Qty0 = Qty0 + Qty
-        devQty = devQty + If(Qty > 0, 1, 0)
+        If Qty > 0 Then devQty = 10
 
         If txtIRCmdQtyDevice11 Is Nothing Then
             Qty = 0
@@ -852,7 +852,7 @@ Partial Public Class IRMBRTUDemoVBWin0
         End If
 
         Qty0 = Qty0 + Qty
-        devQty = devQty + If(Qty > 0, 1, 0)
+        If Qty > 0 Then devQty = 11
 
         txtIRCmdQtyTotal.Text = Qty0.ToString
         txtDeviceQty.Text = devQty.ToString
@@ -883,8 +883,9 @@ Partial Public Class IRMBRTUDemoVBWin0
 
         ' Walks the summary the same contiguous way as in Window_Loaded. The device name is taken
         ' from the last command read for that device, so every command number in the buffer is
-        ' requested exactly once.
+        ' requested exactly once. A device with no commands is listed without a name.
         For i = 0 To IrCmdSummaryArr(0) - 1
+            ucDevNameLen = 0
             For j = 0 To IrCmdSummaryArr(i + 2) - 1
                 CmdIdx = CmdIdx + 1
                 ret = IR_API_Class.IR_GetIrDevCmdNameInBuffer(CmdIdx, devNameArr, CType(devNameArr.Length, UShort), ucDevNameLen, cmdNameArr, CType(cmdNameArr.Length, UShort), ucCmdNameLen)
@@ -1011,7 +1012,7 @@ Partial Public Class IRMBRTUDemoVBWin0
         Qty = 1
         ReDim irCmdQtyArr(12)   ' (0 to 12)
 
-        Dim messageBoxResult As MessageBoxResult = MessageBox.Show("Before pressing this button, press the ""btnSetIRCmdSummaryBuff"" button in advance in group Step 4 to update the IR cmd summary if necessary. " & vbCrLf & "This button will write the IR command summary in the library buffer" & vbCrLf & "to the flash memory of the IR module." & vbCrLf & "Are you sure to proceed?\n", "Warning", System.Windows.MessageBoxButton.YesNo, System.Windows.MessageBoxImage.Exclamation)
+        Dim messageBoxResult As MessageBoxResult = MessageBox.Show("Before pressing this button, press the ""btnSetIRCmdSummaryBuff"" button in advance in group Step 4 to update the IR cmd summary if necessary. " & vbCrLf & "This button will write the IR command summary in the library buffer" & vbCrLf & "to the flash memory of the IR module." & vbCrLf & "Are you sure to proceed?" & vbCrLf, "Warning", System.Windows.MessageBoxButton.YesNo, System.Windows.MessageBoxImage.Exclamation)
 
         If messageBoxResult = System.Windows.MessageBoxResult.No Then
             Exit Sub
@@ -1026,8 +1027,8 @@ Partial Public Class IRMBRTUDemoVBWin0
     End Sub
 
 
-    Private Sub Update_txtIRCmdQtyCurr()
-        txtIRCmdQtyCurr.Text = (ii + 1).ToString
+    Private Sub Update_txtIRCmdQtyCurr(cmdDone As Integer)
+        txtIRCmdQtyCurr.Text = cmdDone.ToString
     End Sub
 
     ''' <summary>
@@ -1039,14 +1040,15 @@ Partial Public Class IRMBRTUDemoVBWin0
         Dim ret As Integer
 
         ret = 0
-        For ii = 0 To IrCmdCurrTotalCmd - 1
+        For ii As Integer = 0 To IrCmdCurrTotalCmd - 1
             ret = IR_API_Class.IR_DLOneIRDataToModule(_comPortNo, _mbID, CUShort(ii + 1))
             If ret <> 0 Then
                 MessageBox.Show("Failed to download IR cmds", "Download Error")
                 Exit Sub
             End If
 
-            Me.Dispatcher.BeginInvoke(New Callback(Sub() Update_txtIRCmdQtyCurr()))
+            Dim cmdDone As Integer = ii + 1
+            Me.Dispatcher.BeginInvoke(New Callback(Sub() Update_txtIRCmdQtyCurr(cmdDone)))
             System.Threading.Thread.Sleep(50)
         Next
 
@@ -1114,14 +1116,15 @@ Partial Public Class IRMBRTUDemoVBWin0
         Dim ret As Integer
 
         ret = 0
-        For ii = 0 To IrCmdCurrTotalCmd - 1
+        For ii As Integer = 0 To IrCmdCurrTotalCmd - 1
             ret = IR_API_Class.IR_LDOneIRDataToAPI(_comPortNo, _mbID, CUShort(ii + 1))
             If ret <> 0 Then
                 MessageBox.Show("Failed to load IR cmds", "load Error")
                 Exit Sub
             End If
 
-            Me.Dispatcher.BeginInvoke(New Callback(Sub() Update_txtIRCmdQtyCurr()))
+            Dim cmdDone As Integer = ii + 1
+            Me.Dispatcher.BeginInvoke(New Callback(Sub() Update_txtIRCmdQtyCurr(cmdDone)))
             System.Threading.Thread.Sleep(50)
         Next
 

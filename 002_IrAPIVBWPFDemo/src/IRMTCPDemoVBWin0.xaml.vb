@@ -44,11 +44,6 @@ Partial Public Class IRMTCPDemoVBWin0
 
     Dim thDwLDIR As Object
     Dim thLDIR As Object
-    ''' <summary>
-    ''' This untyped field is the loop counter of DownloadIRProcess and LoadIRProcess and the
-    ''' progress value of Update_txtIRCmdQtyCurr.
-    ''' </summary>
-    Dim ii
 
 #Region "Initialize_Sub"
 
@@ -274,9 +269,12 @@ Partial Public Class IRMTCPDemoVBWin0
             Exit Sub
         End If
 
-        ' The index comes from a fixed 0 to 9 list and is not checked against moduleCnt, so it
-        ' should stay below the count found.
+        ' The index comes from a fixed 0 to 9 list, so it is checked against the count found.
         Dim moduleIndex As UShort = UShort.Parse(cboModuleInfoIndex.Text)
+        If moduleIndex >= moduleCnt Then
+            MessageBox.Show("Number of IR modules = " & moduleCnt.ToString, "Error", MessageBoxButton.OK, MessageBoxImage.Error)
+            Exit Sub
+        End If
         Dim myResp As SearchRespEth
         myResp = New SearchRespEth
         IR_EthGetSearchModuleInfo(moduleIndex, myResp)
@@ -717,8 +715,9 @@ Partial Public Class IRMTCPDemoVBWin0
         Me.cboIrCmdNameArr.Items.Clear()
         ' IrCmdSummaryArr was just refilled by the call above. A device qty above 11 would index
         ' past element 12 and throw. Each device name comes from the last command read for that
-        ' device. A device with zero commands reuses the previous buffer and length.
+        ' device. A device with zero commands is listed without a name.
         For i As Integer = 0 To IrCmdSummaryArr(0) - 1
+            readDeviceNameLength = 0
             For j As Integer = 0 To IrCmdSummaryArr(i + 2) - 1
                 cmdCnt = cmdCnt + 1
                 retVal = IR_GetIrDevCmdNameInBuffer(cmdCnt, deviceNameLibraryBuf, deviceNameLibraryBuf.Length, readDeviceNameLength, cmdNameLibraryBuf, cmdNameLibraryBuf.Length, readCmdNameLength)
@@ -894,7 +893,7 @@ Partial Public Class IRMTCPDemoVBWin0
 
         Dim retCode As Integer = 0
 
-        For ii = 0 To IrCmdCurrTotalCmd - 1
+        For ii As Integer = 0 To IrCmdCurrTotalCmd - 1
             retCode = IR_MTCP_DLOneIRDataToModule(socketHandle, ii + 1)
             If (retCode <> 0) Then
                 MessageBox.Show("Failed to download IR cmds", "Download Error")
@@ -902,8 +901,9 @@ Partial Public Class IRMTCPDemoVBWin0
             End If
             ' Controls belong to the UI thread, so the progress text is updated through the
             ' dispatcher instead of from this thread.
+            Dim cmdDone As Integer = ii + 1
             Me.Dispatcher.BeginInvoke(Sub()
-                                          Update_txtIRCmdQtyCurr()
+                                          Update_txtIRCmdQtyCurr(cmdDone)
                                       End Sub)
 
             Thread.Sleep(50)
@@ -913,11 +913,11 @@ Partial Public Class IRMTCPDemoVBWin0
     End Sub
 
     ''' <summary>
-    ''' ii is the shared 0-based loop counter of both transfer loops, hence the +1. It is read when
-    ''' the dispatcher runs, so the text shows the count at that moment.
+    ''' cmdDone is the 1-based number of the command just transferred, kept by each loop pass, so
+    ''' the text shows that command even when the dispatcher runs later.
     ''' </summary>
-    Private Sub Update_txtIRCmdQtyCurr()
-        Me.txtIRCmdQtyCurr.Text = (ii + 1).ToString
+    Private Sub Update_txtIRCmdQtyCurr(cmdDone As Integer)
+        Me.txtIRCmdQtyCurr.Text = cmdDone.ToString
     End Sub
 
     Private Sub btnLDOneIRDataToAPI_Click(sender As Object, e As RoutedEventArgs)
@@ -931,14 +931,15 @@ Partial Public Class IRMTCPDemoVBWin0
 
         Dim retCode As Integer = 0
 
-        For ii = 0 To IrCmdCurrTotalCmd - 1
+        For ii As Integer = 0 To IrCmdCurrTotalCmd - 1
             retCode = IR_MTCP_LDOneIRDataToAPI(socketHandle, ii + 1)
             If (retCode <> 0) Then
                 MessageBox.Show("Failed to load IR cmds", "load Error")
                 Exit Sub
             End If
+            Dim cmdDone As Integer = ii + 1
             Me.Dispatcher.BeginInvoke(Sub()
-                                          Update_txtIRCmdQtyCurr()
+                                          Update_txtIRCmdQtyCurr(cmdDone)
                                       End Sub)
 
             Thread.Sleep(50)
@@ -1014,72 +1015,71 @@ Partial Public Class IRMTCPDemoVBWin0
             cmdQty = 0
         End If
         cmdTotal = cmdTotal + cmdQty
-        devQty = devQty + If(cmdQty > 0, 1, 0)
+        If cmdQty > 0 Then devQty = 1
 
         If IsNothing(txtIRCmdQtyDevice2) OrElse Not (Short.TryParse(txtIRCmdQtyDevice2.Text, cmdQty)) Then
             cmdQty = 0
         End If
         cmdTotal = cmdTotal + cmdQty
-        devQty = devQty + If(cmdQty > 0, 1, 0)
+        If cmdQty > 0 Then devQty = 2
 
         If IsNothing(txtIRCmdQtyDevice3) OrElse Not (Short.TryParse(txtIRCmdQtyDevice3.Text, cmdQty)) Then
             cmdQty = 0
         End If
         cmdTotal = cmdTotal + cmdQty
-        devQty = devQty + If(cmdQty > 0, 1, 0)
+        If cmdQty > 0 Then devQty = 3
 
         If IsNothing(txtIRCmdQtyDevice4) OrElse Not (Short.TryParse(txtIRCmdQtyDevice4.Text, cmdQty)) Then
             cmdQty = 0
         End If
         cmdTotal = cmdTotal + cmdQty
-        devQty = devQty + If(cmdQty > 0, 1, 0)
+        If cmdQty > 0 Then devQty = 4
 
         If IsNothing(txtIRCmdQtyDevice5) OrElse Not (Short.TryParse(txtIRCmdQtyDevice5.Text, cmdQty)) Then
             cmdQty = 0
         End If
         cmdTotal = cmdTotal + cmdQty
-        devQty = devQty + If(cmdQty > 0, 1, 0)
+        If cmdQty > 0 Then devQty = 5
 
         If IsNothing(txtIRCmdQtyDevice6) OrElse Not (Short.TryParse(txtIRCmdQtyDevice6.Text, cmdQty)) Then
             cmdQty = 0
         End If
         cmdTotal = cmdTotal + cmdQty
-        devQty = devQty + If(cmdQty > 0, 1, 0)
+        If cmdQty > 0 Then devQty = 6
 
         If IsNothing(txtIRCmdQtyDevice7) OrElse Not (Short.TryParse(txtIRCmdQtyDevice7.Text, cmdQty)) Then
             cmdQty = 0
         End If
         cmdTotal = cmdTotal + cmdQty
-        devQty = devQty + If(cmdQty > 0, 1, 0)
+        If cmdQty > 0 Then devQty = 7
 
         If IsNothing(txtIRCmdQtyDevice8) OrElse Not (Short.TryParse(txtIRCmdQtyDevice8.Text, cmdQty)) Then
             cmdQty = 0
         End If
         cmdTotal = cmdTotal + cmdQty
-        devQty = devQty + If(cmdQty > 0, 1, 0)
+        If cmdQty > 0 Then devQty = 8
 
         If IsNothing(txtIRCmdQtyDevice9) OrElse Not (Short.TryParse(txtIRCmdQtyDevice9.Text, cmdQty)) Then
             cmdQty = 0
         End If
         cmdTotal = cmdTotal + cmdQty
-        devQty = devQty + If(cmdQty > 0, 1, 0)
+        If cmdQty > 0 Then devQty = 9
 
         If IsNothing(txtIRCmdQtyDevice10) OrElse Not (Short.TryParse(txtIRCmdQtyDevice10.Text, cmdQty)) Then
             cmdQty = 0
         End If
         cmdTotal = cmdTotal + cmdQty
-        devQty = devQty + If(cmdQty > 0, 1, 0)
+        If cmdQty > 0 Then devQty = 10
 
         If IsNothing(txtIRCmdQtyDevice11) OrElse Not (Short.TryParse(txtIRCmdQtyDevice11.Text, cmdQty)) Then
             cmdQty = 0
         End If
         cmdTotal = cmdTotal + cmdQty
-        devQty = devQty + If(cmdQty > 0, 1, 0)
+        If cmdQty > 0 Then devQty = 11
 
-        ' The total is the plain sum, and the device qty counts only boxes above zero. Counts 1,
-        ' 2, 3 give a total of 6 and 3 devices. The summary is positional, so non-zero counts must
-        ' run from device 1 without gaps. Counts 2, 0, 3 give 2 devices, and the third count is
-        ' never read by loops that stop at the device qty.
+        ' The total is the plain sum, and the device qty is the last box above zero. Counts 1,
+        ' 2, 3 give a total of 6 and 3 devices. The summary is positional, so counts 2, 0, 3 also
+        ' give 3 devices, and loops that stop at the device qty read the third count.
         Me.txtIRCmdQtyTotal.Text = cmdTotal.ToString
         Me.txtDeviceQty.Text = devQty.ToString
     End Sub

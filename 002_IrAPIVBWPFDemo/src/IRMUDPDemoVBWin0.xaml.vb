@@ -252,8 +252,12 @@ Partial Public Class IRMUDPDemoVBWin0
             Return
         End If
         ' Indexes 0 to 9 are offered, and the library reads the entry at that position in the
-        ' search results.
+        ' search results, so the index must be below the number of modules found.
         Dim moduleIndex As UShort = UShort.Parse(cboModuleInfoIndex.Text)
+        If moduleIndex >= moduleCnt Then
+            MessageBox.Show("Number of IR modules = " & moduleCnt.ToString(), "Error", MessageBoxButton.OK, MessageBoxImage.Error)
+            Return
+        End If
         Dim date_EthRespSearch As IR_API_Class.SearchRespEth = New IR_API_Class.SearchRespEth
         IR_API_Class.IR_EthGetSearchModuleInfo(moduleIndex, date_EthRespSearch)
         ' 33 (0x0021) is the module code also tested by the name check and passed as the module
@@ -659,6 +663,7 @@ Partial Public Class IRMUDPDemoVBWin0
 
         'Add device name and cmd name to cbo items
         For i As Integer = 0 To (IrCmdSummaryArr(0) - 1)
+            devNameLen = 0
             For j As Integer = 0 To (IrCmdSummaryArr(i + 2) - 1)
                 IrCmdTotalQty += 1
                 rtn = IR_API_Class.IR_GetIrDevCmdNameInBuffer(IrCmdTotalQty, devName, devName.Length, devNameLen, cmdName, cmdName.Length, cmdNameLen)
@@ -796,18 +801,12 @@ Partial Public Class IRMUDPDemoVBWin0
         thDwLDIR.Start()
     End Sub
 
-    ''' <summary>
-    ''' This is a field, not a local, so Update_txtIRCmdQtyCurr can read the counter. That callback
-    ''' is queued with BeginInvoke, so the number it shows is whatever ii holds when the callback
-    ''' runs on the UI thread.
-    ''' </summary>
-    Dim ii
     Private Sub DownloadIRProcess()
         Dim rtn As Integer = 0
         ' The loop count comes from IrCmdCurrTotalCmd, which the summary get and set handlers
         ' update. Run one of them first so every stored command is covered. The loop stops at the
         ' first non-zero return, and commands already sent stay sent.
-        For ii = 0 To IrCmdCurrTotalCmd - 1
+        For ii As Integer = 0 To IrCmdCurrTotalCmd - 1
             rtn = IR_API_Class.IR_MUDP_DLOneIRDataToModule(socketHandle, (ii + 1))
             If rtn <> 0 Then
                 MessageBox.Show("Failed to download IR cmds", "Download Error")
@@ -816,14 +815,15 @@ Partial Public Class IRMUDPDemoVBWin0
 
             ' This code runs on a worker thread, so it reaches the text box only through the
             ' window's Dispatcher.
-            Me.Dispatcher.BeginInvoke(New Callback(Sub() Update_txtIRCmdQtyCurr()), {})
+            Dim cmdDone As Integer = ii + 1
+            Me.Dispatcher.BeginInvoke(New Callback(Sub() Update_txtIRCmdQtyCurr(cmdDone)), {})
             Thread.Sleep(50)
         Next
         MessageBox.Show("Download " + IrCmdCurrTotalCmd.ToString() + " IR cmds to the IR modules successfully.", "Download OK")
     End Sub
 
-    Private Sub Update_txtIRCmdQtyCurr()
-        txtIRCmdQtyCurr.Text = (ii + 1).ToString()
+    Private Sub Update_txtIRCmdQtyCurr(cmdDone As Integer)
+        txtIRCmdQtyCurr.Text = cmdDone.ToString()
     End Sub
 
     Private Sub btnLDOneIRDataToAPI_Click(ByVal sender As Object, ByVal e As RoutedEventArgs)
@@ -833,14 +833,15 @@ Partial Public Class IRMUDPDemoVBWin0
 
     Private Sub LoadIRProcess()
         Dim rtn As Integer = 0
-        For ii = 0 To IrCmdCurrTotalCmd - 1
+        For ii As Integer = 0 To IrCmdCurrTotalCmd - 1
             rtn = IR_API_Class.IR_MUDP_LDOneIRDataToAPI(socketHandle, ii + 1)
             If rtn <> 0 Then
                 MessageBox.Show("Failed to load IR cmds", "load Error")
                 Exit Sub
             End If
 
-            Me.Dispatcher.BeginInvoke(New Callback(Sub() Update_txtIRCmdQtyCurr()), {})
+            Dim cmdDone As Integer = ii + 1
+            Me.Dispatcher.BeginInvoke(New Callback(Sub() Update_txtIRCmdQtyCurr(cmdDone)), {})
             Thread.Sleep(50)
         Next
         MessageBox.Show("Load " + IrCmdCurrTotalCmd.ToString() + " IR cmds back to the IR API library successfully.", "Load back OK")
@@ -884,7 +885,7 @@ Partial Public Class IRMUDPDemoVBWin0
     ''' <summary>
     ''' All eleven count boxes share this handler. It derives the total and the device count from
     ''' them. Counts 1, 2, 3 give a total of 6 and 3 devices. An empty or non-numeric box counts as
-    ''' 0. A box adds to the device count only when its value is above 0.
+    ''' 0. The device count is the last box above 0, as the summary is positional.
     ''' </summary>
     Private Sub txtIRCmdQtyDevice1_TextChanged(ByVal sender As Object, ByVal e As TextChangedEventArgs)
         Dim total As Integer = 0
@@ -895,47 +896,47 @@ Partial Public Class IRMUDPDemoVBWin0
         ' while the window is being built.
         If txtIRCmdQtyDevice1 Is Nothing OrElse Not Short.TryParse(txtIRCmdQtyDevice1.Text, IrCmdByDeviceQty) Then IrCmdByDeviceQty = 0
         total = total + IrCmdByDeviceQty
-        deviceQty = deviceQty + If(IrCmdByDeviceQty > 0, 1, 0)
+        If IrCmdByDeviceQty > 0 Then deviceQty = 1
 
         If txtIRCmdQtyDevice2 Is Nothing OrElse Not Short.TryParse(txtIRCmdQtyDevice2.Text, IrCmdByDeviceQty) Then IrCmdByDeviceQty = 0
         total = total + IrCmdByDeviceQty
-        deviceQty = deviceQty + If(IrCmdByDeviceQty > 0, 1, 0)
+        If IrCmdByDeviceQty > 0 Then deviceQty = 2
 
         If txtIRCmdQtyDevice3 Is Nothing OrElse Not Short.TryParse(txtIRCmdQtyDevice3.Text, IrCmdByDeviceQty) Then IrCmdByDeviceQty = 0
         total = total + IrCmdByDeviceQty
-        deviceQty = deviceQty + If(IrCmdByDeviceQty > 0, 1, 0)
+        If IrCmdByDeviceQty > 0 Then deviceQty = 3
 
         If txtIRCmdQtyDevice4 Is Nothing OrElse Not Short.TryParse(txtIRCmdQtyDevice4.Text, IrCmdByDeviceQty) Then IrCmdByDeviceQty = 0
         total = total + IrCmdByDeviceQty
-        deviceQty = deviceQty + If(IrCmdByDeviceQty > 0, 1, 0)
+        If IrCmdByDeviceQty > 0 Then deviceQty = 4
 
         If txtIRCmdQtyDevice5 Is Nothing OrElse Not Short.TryParse(txtIRCmdQtyDevice5.Text, IrCmdByDeviceQty) Then IrCmdByDeviceQty = 0
         total = total + IrCmdByDeviceQty
-        deviceQty = deviceQty + If(IrCmdByDeviceQty > 0, 1, 0)
+        If IrCmdByDeviceQty > 0 Then deviceQty = 5
 
         If txtIRCmdQtyDevice6 Is Nothing OrElse Not Short.TryParse(txtIRCmdQtyDevice6.Text, IrCmdByDeviceQty) Then IrCmdByDeviceQty = 0
         total = total + IrCmdByDeviceQty
-        deviceQty = deviceQty + If(IrCmdByDeviceQty > 0, 1, 0)
+        If IrCmdByDeviceQty > 0 Then deviceQty = 6
 
         If txtIRCmdQtyDevice7 Is Nothing OrElse Not Short.TryParse(txtIRCmdQtyDevice7.Text, IrCmdByDeviceQty) Then IrCmdByDeviceQty = 0
         total = total + IrCmdByDeviceQty
-        deviceQty = deviceQty + If(IrCmdByDeviceQty > 0, 1, 0)
+        If IrCmdByDeviceQty > 0 Then deviceQty = 7
 
         If txtIRCmdQtyDevice8 Is Nothing OrElse Not Short.TryParse(txtIRCmdQtyDevice8.Text, IrCmdByDeviceQty) Then IrCmdByDeviceQty = 0
         total = total + IrCmdByDeviceQty
-        deviceQty = deviceQty + If(IrCmdByDeviceQty > 0, 1, 0)
+        If IrCmdByDeviceQty > 0 Then deviceQty = 8
 
         If txtIRCmdQtyDevice9 Is Nothing OrElse Not Short.TryParse(txtIRCmdQtyDevice9.Text, IrCmdByDeviceQty) Then IrCmdByDeviceQty = 0
         total = total + IrCmdByDeviceQty
-        deviceQty = deviceQty + If(IrCmdByDeviceQty > 0, 1, 0)
+        If IrCmdByDeviceQty > 0 Then deviceQty = 9
 
         If txtIRCmdQtyDevice10 Is Nothing OrElse Not Short.TryParse(txtIRCmdQtyDevice10.Text, IrCmdByDeviceQty) Then IrCmdByDeviceQty = 0
         total = total + IrCmdByDeviceQty
-        deviceQty = deviceQty + If(IrCmdByDeviceQty > 0, 1, 0)
+        If IrCmdByDeviceQty > 0 Then deviceQty = 10
 
         If txtIRCmdQtyDevice11 Is Nothing OrElse Not Short.TryParse(txtIRCmdQtyDevice11.Text, IrCmdByDeviceQty) Then IrCmdByDeviceQty = 0
         total = total + IrCmdByDeviceQty
-        deviceQty = deviceQty + If(IrCmdByDeviceQty > 0, 1, 0)
+        If IrCmdByDeviceQty > 0 Then deviceQty = 11
 
         txtIRCmdQtyTotal.Text = total.ToString()
         txtDeviceQty.Text = deviceQty.ToString()
