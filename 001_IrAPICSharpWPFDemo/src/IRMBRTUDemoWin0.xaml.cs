@@ -400,7 +400,7 @@ namespace IrAPI_CSharpWPFDemo
                 b3 = (byte)(info >> 8);
                 b4 = (byte)(info);
 
-                msg = string.Format("NIC IPAddr = 0x" + info.ToString("X") + " := " + b1.ToString() + "." + b2.ToString() + "." + b3.ToString() + "." + b4.ToString() + "\nNIC Description = {0}", System.Text.Encoding.ASCII.GetString(descriptArr));
+                msg = string.Format("NIC IPAddr = 0x" + info.ToString("X") + " := " + b1.ToString() + "." + b2.ToString() + "." + b3.ToString() + "." + b4.ToString() + "\nNIC Description = {0}", System.Text.Encoding.ASCII.GetString(descriptArr, 0, byteLen));
                 MessageBox.Show(msg, "Check NIC Result");
             }
         }
@@ -494,14 +494,14 @@ namespace IrAPI_CSharpWPFDemo
             }
 
             // The new ID to store in the module comes from the Step 3 combo.
-            _mbID = byte.Parse(cboMBNetID2_GS.Text);
+            byte newID = byte.Parse(cboMBNetID2_GS.Text);
 
             set.ucBaudrateIndex = _baudRateIndex;
             set.ucData = _databits;
             set.ucParity = _parity;
             set.ucStop = _stopbitsIndex;
             set.usGapTime = ushort.Parse(txtGapTime.Text);
-            set.ucNetID = _mbID;
+            set.ucNetID = newID;
             set.usMBRespDlyT = ushort.Parse(txtMBRespDelayTime.Text);
 
             // The request is addressed to the ID currently selected in Step 1, not to the new one.
@@ -512,6 +512,7 @@ namespace IrAPI_CSharpWPFDemo
 
             if (retCode == 0)
             {
+                _mbID = newID;
                 MessageBox.Show("Set OK!\n Please close COM and open COM in new Settings!!!", "OK");
             }
             else
@@ -714,9 +715,10 @@ namespace IrAPI_CSharpWPFDemo
 
             // IRCmdNo runs across all devices, so command numbers continue from one device to the
             // next. Each device label uses the device name returned by the last read in its inner
-            // loop.
+            // loop; a device with no commands gets no name.
             for (int j = 0; j < IrCmdSummaryArr[0]; j++)
             {
+                devLen = 0;
                 for (int i = 0; i < IrCmdSummaryArr[j + 2]; i++)
                 {
                     retCode = IR_API_Class.IR_GetIrDevCmdNameInBuffer(IRCmdNo = (UInt16)(IRCmdNo + 1), dev, (UInt16)dev.Length, ref devLen, cmdName, (UInt16)cmdName.Length, ref cmdNameLen);
@@ -847,9 +849,10 @@ namespace IrAPI_CSharpWPFDemo
                     MessageBox.Show("Failed to download IR cmds", "Download Error");
                     return;
                 }
+                int cmdDone = i + 1;
                 this.Dispatcher.BeginInvoke(new Action(() =>
                 {
-                    txtIRCmdQtyCurr.Text = (i + 1).ToString();
+                    txtIRCmdQtyCurr.Text = cmdDone.ToString();
                 }));
                 // Pauses 50 ms between commands. For 6 commands this adds about 300 ms.
                 Thread.Sleep(50);
@@ -919,9 +922,10 @@ namespace IrAPI_CSharpWPFDemo
                     return;
             }
 
+                int cmdDone = i + 1;
                 this.Dispatcher.BeginInvoke(new Action(() =>
                 {
-                    txtIRCmdQtyCurr.Text = (i + 1).ToString();
+                    txtIRCmdQtyCurr.Text = cmdDone.ToString();
                 }));
                 // Pauses 50 ms between commands, as in the download.
                 Thread.Sleep(50);
@@ -953,7 +957,8 @@ namespace IrAPI_CSharpWPFDemo
         /// This is a shared handler for all 11 count boxes. The null checks are needed because
         /// TextChanged fires while InitializeComponent is still creating the later boxes. Text that
         /// is not numeric counts as 0. With 1, 2, 3 and the rest 0, the total is 6 and the device
-        /// count is 3. A device is counted whenever its count is above zero, wherever its box is.
+        /// count is 3. The summary is positional, so the device count is the last box above zero:
+        /// 2, 0, 3 gives 3 devices.
         /// </summary>
         private void txtIRCmdQtyDevice1_TextChanged(object sender, TextChangedEventArgs e)
         {
@@ -967,76 +972,76 @@ namespace IrAPI_CSharpWPFDemo
                 integer = 0;
             }
             totalQty += integer;
-            deviceQty += (integer>0)?1:0;
+            if (integer > 0) deviceQty = 1;
             if (null == txtIRCmdQtyDevice2 || !int.TryParse(txtIRCmdQtyDevice2.Text, out integer))
             {
                 integer = 0;
             }
             totalQty += integer;
-            deviceQty += (integer > 0) ? 1 : 0;
+            if (integer > 0) deviceQty = 2;
 
             if (null == txtIRCmdQtyDevice3 || !int.TryParse(txtIRCmdQtyDevice3.Text, out integer))
             {
                 integer = 0;
             }
             totalQty += integer;
-            deviceQty += (integer > 0) ? 1 : 0;
+            if (integer > 0) deviceQty = 3;
 
             if (null == txtIRCmdQtyDevice4 || !int.TryParse(txtIRCmdQtyDevice4.Text, out integer))
             {
                 integer = 0;
             }
             totalQty += integer;
-            deviceQty += (integer > 0) ? 1 : 0;
+            if (integer > 0) deviceQty = 4;
 
             if (null == txtIRCmdQtyDevice5 || !int.TryParse(txtIRCmdQtyDevice5.Text, out integer))
             {
                 integer = 0;
             }
             totalQty += integer;
-            deviceQty += (integer > 0) ? 1 : 0;
+            if (integer > 0) deviceQty = 5;
 
             if (null == txtIRCmdQtyDevice6 || !int.TryParse(txtIRCmdQtyDevice6.Text, out integer))
             {
                 integer = 0;
             }
             totalQty += integer;
-            deviceQty += (integer > 0) ? 1 : 0;
+            if (integer > 0) deviceQty = 6;
 
             if (null == txtIRCmdQtyDevice7 || !int.TryParse(txtIRCmdQtyDevice7.Text, out integer))
             {
                 integer = 0;
             }
             totalQty += integer;
-            deviceQty += (integer > 0) ? 1 : 0;
+            if (integer > 0) deviceQty = 7;
 
             if (null == txtIRCmdQtyDevice8 || !int.TryParse(txtIRCmdQtyDevice8.Text, out integer))
             {
                 integer = 0;
             }
             totalQty += integer;
-            deviceQty += (integer > 0) ? 1 : 0;
+            if (integer > 0) deviceQty = 8;
 
             if (null == txtIRCmdQtyDevice9 || !int.TryParse(txtIRCmdQtyDevice9.Text, out integer))
             {
                 integer = 0;
             }
             totalQty += integer;
-            deviceQty += (integer > 0) ? 1 : 0;
+            if (integer > 0) deviceQty = 9;
 
             if (null == txtIRCmdQtyDevice10 || !int.TryParse(txtIRCmdQtyDevice10.Text, out integer))
             {
                 integer = 0;
             }
             totalQty += integer;
-            deviceQty += (integer > 0) ? 1 : 0;
+            if (integer > 0) deviceQty = 10;
 
             if (null == txtIRCmdQtyDevice11 || !int.TryParse(txtIRCmdQtyDevice11.Text, out integer))
             {
                 integer = 0;
             }
             totalQty += integer;
-            deviceQty += (integer > 0) ? 1 : 0;
+            if (integer > 0) deviceQty = 11;
 
             txtIRCmdQtyTotal.Text = totalQty.ToString();
             txtDeviceQty.Text = deviceQty.ToString();

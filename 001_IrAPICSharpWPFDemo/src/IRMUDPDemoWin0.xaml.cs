@@ -241,9 +241,13 @@ namespace IrAPI_CSharpWPFDemo
                 MessageBox.Show("No modules found!\nClick the \"Search IR-712-MTCP\" first.", "Error", MessageBoxButton.OK, MessageBoxImage.Error);
                 return;
             }
-            // The index is the position in the search results. Values above the found count are
-            // not checked here.
+            // The index is the position in the search results, so it must be below the found count.
             ushort index = Convert.ToUInt16(cboModuleInfoIndex.Text);
+            if (index >= moduleCnt)
+            {
+                MessageBox.Show("Number of IR modules = " + moduleCnt.ToString(), "Error", MessageBoxButton.OK, MessageBoxImage.Error);
+                return;
+            }
             IR_API_Class.SearchRespEth module = new IR_API_Class.SearchRespEth();
             IR_API_Class.IR_EthGetSearchModuleInfo(index, ref module);
             // The value 33 is the same identifier that btnChkModuleName_Click checks and that is
@@ -678,10 +682,10 @@ namespace IrAPI_CSharpWPFDemo
             // The list is rebuilt from the summary: an outer loop over devices and an inner loop
             // over that device's command count, with serials numbered from 1 across all devices.
             // The device name shown is the one returned for that device's last command. A device
-            // with a count of 0 never fetches a name, so it shows whichever device name was read
-            // last.
+            // with a count of 0 never fetches a name, so it is listed without one.
             for (int k = 0; k < IrCmdSummaryArr[0]; k++)
             {
+                devNameByteLen = 0;
                 for (int i = 0; i < IrCmdSummaryArr[k + 2]; i++)
                 {
                     rtn = IR_API_Class.IR_GetIrDevCmdNameInBuffer(++idx, devName, (ushort)devName.Length, ref devNameByteLen, cmdName, (ushort)cmdName.Length, ref cmdNameByteLen);
@@ -808,11 +812,12 @@ namespace IrAPI_CSharpWPFDemo
                     MessageBox.Show("Failed to download IR cmds", "Download Error");
                     return;
                 }
-                // BeginInvoke queues the update without waiting. The lambda captures the loop
-                // variable, so it may show a later count than the command that has just finished.
+                // BeginInvoke queues the update without waiting. The lambda captures this
+                // command's own count, so it shows the command that has just finished.
+                int cmdDone = i + 1;
                 Dispatcher.BeginInvoke((Action)(() =>
                 {
-                    txtIRCmdQtyCurr.Text = (i + 1).ToString();
+                    txtIRCmdQtyCurr.Text = cmdDone.ToString();
                 }));
                 // Adds a short pause between commands to the module. Each transfer still takes at
                 // least 50 ms per command.
@@ -878,9 +883,10 @@ namespace IrAPI_CSharpWPFDemo
                     MessageBox.Show("Failed to load IR cmds", "load Error");
                     return;
                 }
+                int cmdDone = i + 1;
                 Dispatcher.BeginInvoke((Action)(() => 
                 {
-                    txtIRCmdQtyCurr.Text = (i+1).ToString();
+                    txtIRCmdQtyCurr.Text = cmdDone.ToString();
                 }));
                 Thread.Sleep(50);
             }
@@ -920,20 +926,20 @@ namespace IrAPI_CSharpWPFDemo
             int devCnt = 0;
             
             // Each line parses one per-device count, treating unparsable text as 0, and adds it to
-            // the total. A device counts toward the device quantity only when its count is above
-            // zero, so a device with 0 commands between two non-zero ones is not counted. Example:
-            // counts 1, 2, 3 and the rest 0 give a total of 6 and 3 devices.
-            if ((txtIRCmdQtyDevice1 == null) || (!Int32.TryParse(txtIRCmdQtyDevice1.Text, out valDevice))) valDevice = 0; valTotal += valDevice; devCnt += (valDevice > 0) ? 1 : 0;
-            if ((txtIRCmdQtyDevice2 == null) || (!Int32.TryParse(txtIRCmdQtyDevice2.Text, out valDevice))) valDevice = 0; valTotal += valDevice; devCnt += (valDevice > 0) ? 1 : 0;
-            if ((txtIRCmdQtyDevice3 == null) || (!Int32.TryParse(txtIRCmdQtyDevice3.Text, out valDevice))) valDevice = 0; valTotal += valDevice; devCnt += (valDevice > 0) ? 1 : 0;
-            if ((txtIRCmdQtyDevice4 == null) || (!Int32.TryParse(txtIRCmdQtyDevice4.Text, out valDevice))) valDevice = 0; valTotal += valDevice; devCnt += (valDevice > 0) ? 1 : 0;
-            if ((txtIRCmdQtyDevice5 == null) || (!Int32.TryParse(txtIRCmdQtyDevice5.Text, out valDevice))) valDevice = 0; valTotal += valDevice; devCnt += (valDevice > 0) ? 1 : 0;
-            if ((txtIRCmdQtyDevice6 == null) || (!Int32.TryParse(txtIRCmdQtyDevice6.Text, out valDevice))) valDevice = 0; valTotal += valDevice; devCnt += (valDevice > 0) ? 1 : 0;
-            if ((txtIRCmdQtyDevice7 == null) || (!Int32.TryParse(txtIRCmdQtyDevice7.Text, out valDevice))) valDevice = 0; valTotal += valDevice; devCnt += (valDevice > 0) ? 1 : 0;
-            if ((txtIRCmdQtyDevice8 == null) || (!Int32.TryParse(txtIRCmdQtyDevice8.Text, out valDevice))) valDevice = 0; valTotal += valDevice; devCnt += (valDevice > 0) ? 1 : 0;
-            if ((txtIRCmdQtyDevice9 == null) || (!Int32.TryParse(txtIRCmdQtyDevice9.Text, out valDevice))) valDevice = 0; valTotal += valDevice; devCnt += (valDevice > 0) ? 1 : 0;
-            if ((txtIRCmdQtyDevice10 == null) || (!Int32.TryParse(txtIRCmdQtyDevice10.Text, out valDevice))) valDevice = 0; valTotal += valDevice; devCnt += (valDevice > 0) ? 1 : 0;
-            if ((txtIRCmdQtyDevice11 == null) || (!Int32.TryParse(txtIRCmdQtyDevice11.Text, out valDevice))) valDevice = 0; valTotal += valDevice; devCnt += (valDevice > 0) ? 1 : 0;
+            // the total. The summary is positional, so the device quantity is the last device whose
+            // count is above zero, and a device with 0 commands between two non-zero ones counts.
+            // Example: counts 1, 2, 3 and the rest 0 give a total of 6 and 3 devices.
+            if ((txtIRCmdQtyDevice1 == null) || (!Int32.TryParse(txtIRCmdQtyDevice1.Text, out valDevice))) valDevice = 0; valTotal += valDevice; if (valDevice > 0) devCnt = 1;
+            if ((txtIRCmdQtyDevice2 == null) || (!Int32.TryParse(txtIRCmdQtyDevice2.Text, out valDevice))) valDevice = 0; valTotal += valDevice; if (valDevice > 0) devCnt = 2;
+            if ((txtIRCmdQtyDevice3 == null) || (!Int32.TryParse(txtIRCmdQtyDevice3.Text, out valDevice))) valDevice = 0; valTotal += valDevice; if (valDevice > 0) devCnt = 3;
+            if ((txtIRCmdQtyDevice4 == null) || (!Int32.TryParse(txtIRCmdQtyDevice4.Text, out valDevice))) valDevice = 0; valTotal += valDevice; if (valDevice > 0) devCnt = 4;
+            if ((txtIRCmdQtyDevice5 == null) || (!Int32.TryParse(txtIRCmdQtyDevice5.Text, out valDevice))) valDevice = 0; valTotal += valDevice; if (valDevice > 0) devCnt = 5;
+            if ((txtIRCmdQtyDevice6 == null) || (!Int32.TryParse(txtIRCmdQtyDevice6.Text, out valDevice))) valDevice = 0; valTotal += valDevice; if (valDevice > 0) devCnt = 6;
+            if ((txtIRCmdQtyDevice7 == null) || (!Int32.TryParse(txtIRCmdQtyDevice7.Text, out valDevice))) valDevice = 0; valTotal += valDevice; if (valDevice > 0) devCnt = 7;
+            if ((txtIRCmdQtyDevice8 == null) || (!Int32.TryParse(txtIRCmdQtyDevice8.Text, out valDevice))) valDevice = 0; valTotal += valDevice; if (valDevice > 0) devCnt = 8;
+            if ((txtIRCmdQtyDevice9 == null) || (!Int32.TryParse(txtIRCmdQtyDevice9.Text, out valDevice))) valDevice = 0; valTotal += valDevice; if (valDevice > 0) devCnt = 9;
+            if ((txtIRCmdQtyDevice10 == null) || (!Int32.TryParse(txtIRCmdQtyDevice10.Text, out valDevice))) valDevice = 0; valTotal += valDevice; if (valDevice > 0) devCnt = 10;
+            if ((txtIRCmdQtyDevice11 == null) || (!Int32.TryParse(txtIRCmdQtyDevice11.Text, out valDevice))) valDevice = 0; valTotal += valDevice; if (valDevice > 0) devCnt = 11;
             txtIRCmdQtyTotal.Text = valTotal.ToString();
             txtDeviceQty.Text = devCnt.ToString();
         }

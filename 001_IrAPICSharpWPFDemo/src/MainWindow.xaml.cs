@@ -280,6 +280,11 @@ namespace IrAPI_CSharpWPFDemo
             }
 
             ushort index = ushort.Parse(cboModuleInfoIndex.Text);
+            if (index >= moduleCnt)
+            {
+                MessageBox.Show("Number of IR modules = " + moduleCnt.ToString(), "Error", MessageBoxButton.OK, MessageBoxImage.Hand);
+                return;
+            }
             IR_API_Class.SearchRespEth respData = new IR_API_Class.SearchRespEth();
 
             IR_API_Class.IR_EthGetSearchModuleInfo(index, ref respData);
@@ -721,7 +726,8 @@ namespace IrAPI_CSharpWPFDemo
             {
                 // Command names are read with a running 1-based index across all devices; the
                 // device name taken after the inner loop comes from that device's last command. A
-                // device with zero commands therefore shows the previous name again.
+                // device with zero commands therefore shows no name.
+                deviceBuffLen1 = 0;
                 for (int j = 0; j < IrCmdSummaryArr[i + 2]; j++)
                 {
                     rtn = IR_API_Class.IR_GetIrDevCmdNameInBuffer(++grobalDevCmdIdx, deviceBuff, (ushort)(deviceBuff.Length), ref deviceBuffLen1, cmdBuff, (ushort)cmdBuff.Length, ref cmdBuffLen1);
@@ -838,11 +844,11 @@ namespace IrAPI_CSharpWPFDemo
                 }
                 // Text boxes may only be touched on the UI thread, so progress goes through the
                 // Dispatcher.
+                int cmdDone = i + 1;
                 this.Dispatcher.BeginInvoke((Action)(() =>
                 {
-                    // The lambda captures the loop variable i, so the value shown is whatever i
-                    // holds when the UI thread runs it.
-                    txtIRCmdQtyCurr.Text = (i + 1).ToString();
+                    // The lambda captures cmdDone, this command's own count, not the loop variable.
+                    txtIRCmdQtyCurr.Text = cmdDone.ToString();
                 }));
 
                 // Each command is followed by a 50 ms pause, e.g. 6 commands add about 300 ms in
@@ -905,9 +911,10 @@ namespace IrAPI_CSharpWPFDemo
                     return;
                 }
 
+                int cmdDone = i + 1;
                 this.Dispatcher.BeginInvoke((Action)(() =>
                 {
-                    txtIRCmdQtyCurr.Text = (i + 1).ToString();
+                    txtIRCmdQtyCurr.Text = cmdDone.ToString();
                 }));
 
                 Thread.Sleep(50);
@@ -932,8 +939,8 @@ namespace IrAPI_CSharpWPFDemo
 
         /// <summary>
         /// Shared by all eleven count boxes. Text that is empty or not a number counts as zero, and
-        /// a device counts toward the device total only when its count is above zero, e.g.
-        /// 1,2,3,0... gives 3 devices and 6 commands.
+        /// the device total is the last device whose count is above zero, e.g. 1,2,3,0... gives 3
+        /// devices and 6 commands, and 1,0,3,0... gives 3 devices.
         /// </summary>
         private void txtIRCmdQtyDevice1_TextChanged(object sender, TextChangedEventArgs e)
         {
@@ -946,47 +953,47 @@ namespace IrAPI_CSharpWPFDemo
             // boxes, before later ones exist.
             if (txtIRCmdQtyDevice1 == null || !int.TryParse(txtIRCmdQtyDevice1.Text, out qtyInDevice)) qtyInDevice = 0;
             devQtyTotal += qtyInDevice;
-            devCnt += qtyInDevice > 0 ? 1 : 0;
+            if (qtyInDevice > 0) devCnt = 1;
 
             if (txtIRCmdQtyDevice2 == null || !int.TryParse(txtIRCmdQtyDevice2.Text, out qtyInDevice)) qtyInDevice = 0;
             devQtyTotal += qtyInDevice;
-            devCnt += qtyInDevice > 0 ? 1 : 0;
+            if (qtyInDevice > 0) devCnt = 2;
 
             if (txtIRCmdQtyDevice3 == null || !int.TryParse(txtIRCmdQtyDevice3.Text, out qtyInDevice)) qtyInDevice = 0;
             devQtyTotal += qtyInDevice;
-            devCnt += qtyInDevice > 0 ? 1 : 0;
+            if (qtyInDevice > 0) devCnt = 3;
 
             if (txtIRCmdQtyDevice4 == null || !int.TryParse(txtIRCmdQtyDevice4.Text, out qtyInDevice)) qtyInDevice = 0;
             devQtyTotal += qtyInDevice;
-            devCnt += qtyInDevice > 0 ? 1 : 0;
+            if (qtyInDevice > 0) devCnt = 4;
 
             if (txtIRCmdQtyDevice5 == null || !int.TryParse(txtIRCmdQtyDevice5.Text, out qtyInDevice)) qtyInDevice = 0;
             devQtyTotal += qtyInDevice;
-            devCnt += qtyInDevice > 0 ? 1 : 0;
+            if (qtyInDevice > 0) devCnt = 5;
 
             if (txtIRCmdQtyDevice6 == null || !int.TryParse(txtIRCmdQtyDevice6.Text, out qtyInDevice)) qtyInDevice = 0;
             devQtyTotal += qtyInDevice;
-            devCnt += qtyInDevice > 0 ? 1 : 0;
+            if (qtyInDevice > 0) devCnt = 6;
 
             if (txtIRCmdQtyDevice7 == null || !int.TryParse(txtIRCmdQtyDevice7.Text, out qtyInDevice)) qtyInDevice = 0;
             devQtyTotal += qtyInDevice;
-            devCnt += qtyInDevice > 0 ? 1 : 0;
+            if (qtyInDevice > 0) devCnt = 7;
 
             if (txtIRCmdQtyDevice8 == null || !int.TryParse(txtIRCmdQtyDevice8.Text, out qtyInDevice)) qtyInDevice = 0;
             devQtyTotal += qtyInDevice;
-            devCnt += qtyInDevice > 0 ? 1 : 0;
+            if (qtyInDevice > 0) devCnt = 8;
 
             if (txtIRCmdQtyDevice9 == null || !int.TryParse(txtIRCmdQtyDevice9.Text, out qtyInDevice)) qtyInDevice = 0;
             devQtyTotal += qtyInDevice;
-            devCnt += qtyInDevice > 0 ? 1 : 0;
+            if (qtyInDevice > 0) devCnt = 9;
 
             if (txtIRCmdQtyDevice10 == null || !int.TryParse(txtIRCmdQtyDevice10.Text, out qtyInDevice)) qtyInDevice = 0;
             devQtyTotal += qtyInDevice;
-            devCnt += qtyInDevice > 0 ? 1 : 0;
+            if (qtyInDevice > 0) devCnt = 10;
 
             if (txtIRCmdQtyDevice11 == null || !int.TryParse(txtIRCmdQtyDevice11.Text, out qtyInDevice)) qtyInDevice = 0;
             devQtyTotal += qtyInDevice;
-            devCnt += qtyInDevice > 0 ? 1 : 0;
+            if (qtyInDevice > 0) devCnt = 11;
 
             txtIRCmdQtyTotal.Text = devQtyTotal.ToString();
             txtDeviceQty.Text = devCnt.ToString();
