@@ -188,7 +188,7 @@ namespace IrAPI_CSharpWPFDemo
             cboIrCmdNameArr.SelectedIndex = 0;
 
             int retCode = 0;
-            UInt16 netID = 33;          // 33 for IR712A, 1 for IR210.
+            UInt16 moduleIndex = 33;          // 33 for IR712A, 1 for IR210.
             UInt16[] dataArr = new UInt16[13];
 
             // Each value is stored both in the array sent to the library buffer and in the local
@@ -199,7 +199,7 @@ namespace IrAPI_CSharpWPFDemo
             IrCmdSummaryArr[2] = (int)(dataArr[2] = 1);
             IrCmdSummaryArr[3] = (int)(dataArr[3] = 2);
             IrCmdSummaryArr[4] = (int)(dataArr[4] = 3);
-            retCode = IR_API_Class.IR_SetIRCmdSummaryBuffer(netID, dataArr, (UInt16)dataArr.Length);
+            retCode = IR_API_Class.IR_SetIRCmdSummaryBuffer(moduleIndex, dataArr, (UInt16)dataArr.Length);
 
             byte[] dev;
             byte[] cmdName;
@@ -554,13 +554,13 @@ namespace IrAPI_CSharpWPFDemo
         private void btnGetIRCmdSummaryBuff_Click(object sender, RoutedEventArgs e)
         {
             int retCode = 0;
-            UInt16 netID = 1;
+            UInt16 moduleIndex = 1;
             UInt16[] dataArr = new UInt16[13];
             string str = string.Empty;
 
             // Reads the 13-word summary from the library buffer, not from the module. The local
             // counts are refreshed so that device offsets and thread loop bounds follow it.
-            retCode = IR_API_Class.IR_GetIRCmdSummaryBuffer(netID, dataArr, (UInt16)dataArr.Length);
+            retCode = IR_API_Class.IR_GetIRCmdSummaryBuffer(moduleIndex, dataArr, (UInt16)dataArr.Length);
             for (int i = 0; i < dataArr.Length; i++)
             {
                 if (i == (dataArr.Length - 1))
@@ -596,7 +596,7 @@ namespace IrAPI_CSharpWPFDemo
         private void btnSetIRCmdSummaryBuff_Click(object sender, RoutedEventArgs e)
         {
             int retCode = 0;
-            UInt16 netID = 1;
+            UInt16 moduleIndex = 1;
             UInt16[] dataArr = new UInt16[13];
             string str = string.Empty;
 
@@ -618,7 +618,7 @@ namespace IrAPI_CSharpWPFDemo
             dataArr[11] = UInt16.Parse(txtIRCmdQtyDevice10.Text);
             dataArr[12] = UInt16.Parse(txtIRCmdQtyDevice11.Text);
 
-            retCode = IR_API_Class.IR_SetIRCmdSummaryBuffer(netID, dataArr, (UInt16)dataArr.Length);
+            retCode = IR_API_Class.IR_SetIRCmdSummaryBuffer(moduleIndex, dataArr, (UInt16)dataArr.Length);
             for (int i = 0; i < dataArr.Length; i++)
             {
                 str += dataArr[i].ToString("X4") + " ";
@@ -797,11 +797,11 @@ namespace IrAPI_CSharpWPFDemo
 
         private void btnClearOneIRDataInLib_Click(object sender, RoutedEventArgs e)
         {
-            UInt16 netID = 33;  // 33 for IR712A, 1 for IR210.
+            UInt16 moduleIndex = 33;  // 33 for IR712A, 1 for IR210.
             int selectedIdx = cboIrCmdNameArr.SelectedIndex;
             // Clears the learned data of the selected command in the library. The indicator is
             // refreshed even if the call fails.
-            int retCode = IR_API_Class.IR_ClearOneIRLrnDataInAPI((UInt16)(selectedIdx + 1), netID);
+            int retCode = IR_API_Class.IR_ClearOneIRLrnDataInAPI((UInt16)(selectedIdx + 1), moduleIndex);
             if (retCode != 0)
             {
                 MessageBox.Show("IR_ClearOneIRLrnDataInAPI() return error code = " + retCode.ToString(), "IR_ClearOneIRLrnDataInAPI Error");
@@ -813,7 +813,7 @@ namespace IrAPI_CSharpWPFDemo
         private void btnSetIRCmdSummary_Click(object sender, RoutedEventArgs e)
         {
             int retCode = 0;
-            UInt16 netID = 1;
+            UInt16 moduleIndex = 1;
             UInt16[] dataArr = new UInt16[13];
             MessageBoxResult result = MessageBox.Show("Before pressing this button, press the \"btnSetIRCmdSummaryBuff\" button in advance in group Step 4 to update the IR cmd summary if necessary. \nThis button will write the IR command summary in the library buffer \nto the flash memory of the IR module.\nAre you sure to proceed?\n", "Warning", MessageBoxButton.YesNo, MessageBoxImage.Exclamation);
             if (result == MessageBoxResult.No)
@@ -823,7 +823,7 @@ namespace IrAPI_CSharpWPFDemo
             // Pushes the Step 4 count boxes into the library buffer before writing the summary to
             // the module flash, so the flash receives the counts currently shown.
             btnSetIRCmdSummaryBuff_Click(sender, e);
-            retCode = IR_API_Class.IR_SetIRCmdSummary(_comPortNo, _mbID, netID);
+            retCode = IR_API_Class.IR_SetIRCmdSummary(_comPortNo, _mbID, moduleIndex);
             txtSetIRCmdSummaryRtn.Text = retCode.ToString();
         }
 
@@ -870,13 +870,13 @@ namespace IrAPI_CSharpWPFDemo
         private void btnGetIRCmdSummary_Click(object sender, RoutedEventArgs e)
         {
             int retCode = 0;
-            UInt16 netID = 1;
+            UInt16 moduleIndex = 1;
             UInt16[] dataArr = new UInt16[13];
             string str = string.Empty;
 
             // Reads the summary stored in the module. On success, the local counts are replaced,
             // so later downloads and loads use the module's totals.
-            retCode = IR_API_Class.IR_GetIRCmdSummary(_comPortNo, _mbID, netID, dataArr, (UInt16)dataArr.Length);
+            retCode = IR_API_Class.IR_GetIRCmdSummary(_comPortNo, _mbID, moduleIndex, dataArr, (UInt16)dataArr.Length);
             txtGetIRCmdSummaryRtn.Text = retCode.ToString();
             if (retCode == 0)
             {

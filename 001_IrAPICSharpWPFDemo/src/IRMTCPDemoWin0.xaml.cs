@@ -144,7 +144,7 @@ namespace IrAPI_CSharpWPFDemo
             // Seeds the library buffer with a fixed three-device, six-command summary that matches
             // deviceNameArr and cmdNameArr filled above; changing one side without the other
             // misaligns names and counts.
-            ushort moduleIndex = (ushort)IRAPI_Ns.IR_API_Class.IRSearchModuleIndex.IR_712_MTCP;
+            ushort moduleIndex = (ushort)IR_API_Class.IRSearchModuleIndex.IR_712_MTCP;
             // Two header slots (device count, total commands) plus one count per device, 11
             // devices at most, which is why deviceNameArr holds 11 entries and the per-device text
             // boxes stop at 11.
@@ -289,9 +289,9 @@ namespace IrAPI_CSharpWPFDemo
 
             IR_API_Class.IR_EthGetSearchModuleInfo(index, ref respData);
 
-            // 33 is the module index the search response uses for this model, the same value used
-            // as moduleIndex in the summary calls.
-            if (respData.ucModIndex == 33) txtModuleName_S.Text = "IR-712-MTCP";
+            // IR_712_MTCP is the module index the search response uses for this model, the same
+            // value used as moduleIndex in the summary calls.
+            if (respData.ucModIndex == (byte)IR_API_Class.IRSearchModuleIndex.IR_712_MTCP) txtModuleName_S.Text = "IR-712-MTCP";
             else txtModuleName_S.Text = "???";
 
 
@@ -421,7 +421,7 @@ namespace IrAPI_CSharpWPFDemo
             ushort modIdx = 0;
 
             int rtn = IR_API_Class.IR_MTCP_ChkModuleName(socketHandle, ref modIdx);
-            if (modIdx == (ushort)33) txtModuleIndex.Text = "IR-712-MTCP";
+            if (modIdx == (ushort)IR_API_Class.IRSearchModuleIndex.IR_712_MTCP) txtModuleIndex.Text = "IR-712-MTCP";
         }
 
         private void btnMTCPGetBasicSettings_Click(object sender, RoutedEventArgs e)
@@ -578,7 +578,7 @@ namespace IrAPI_CSharpWPFDemo
         private void btnGetIRCmdSummaryBuff_Click(object sender, RoutedEventArgs e)
         {
             int rtn = 0;
-            ushort moduleIndex = 33;
+            ushort moduleIndex = (ushort)IR_API_Class.IRSearchModuleIndex.IR_712_MTCP;
             ushort[] dataArr = new ushort[1 + 1 + 11];
             string tmpStr = string.Empty;
 
@@ -619,7 +619,7 @@ namespace IrAPI_CSharpWPFDemo
         private void btnSetIRCmdSummaryBuff_Click(object sender, RoutedEventArgs e)
         {
             int rtn = 0;
-            ushort moduleIndex = (ushort)IRAPI_Ns.IR_API_Class.IRSearchModuleIndex.IR_712_MTCP;
+            ushort moduleIndex = (ushort)IR_API_Class.IRSearchModuleIndex.IR_712_MTCP;
             ushort[] dataArr = new ushort[1 + 1 + 11];
             string tmpStr = string.Empty;
 
@@ -793,10 +793,10 @@ namespace IrAPI_CSharpWPFDemo
 
         private void btnClearOneIRDataInLib_Click(object sender, RoutedEventArgs e)
         {
-            ushort ModIndex = (ushort)IR_API_Class.IRSearchModuleIndex.IR_712_MTCP; int rtn = 0;
+            ushort moduleIndex = (ushort)IR_API_Class.IRSearchModuleIndex.IR_712_MTCP; int rtn = 0;
             int cmdIndex = cboIrCmdNameArr.SelectedIndex;
 
-            rtn = IR_API_Class.IR_ClearOneIRLrnDataInAPI((ushort)(cmdIndex + 1), ModIndex);
+            rtn = IR_API_Class.IR_ClearOneIRLrnDataInAPI((ushort)(cmdIndex + 1), moduleIndex);
             if (rtn != 0) MessageBox.Show("IR_ClearOneIRLrnDataInAPI() return error code = " + rtn.ToString(), "IR_ClearOneIRLrnDataInAPI Error");
             cboIrCmdNameArr_DropDownClosed(sender, e);
 
@@ -805,7 +805,7 @@ namespace IrAPI_CSharpWPFDemo
         private void btnSetIRCmdSummary_Click(object sender, RoutedEventArgs e)
         {
             int rtn = 0;
-            ushort moduleIndex = (ushort)IRAPI_Ns.IR_API_Class.IRSearchModuleIndex.IR_712_MTCP;
+            ushort moduleIndex = (ushort)IR_API_Class.IRSearchModuleIndex.IR_712_MTCP;
             ushort[] dataArr = new ushort[1 + 1 + 11];
 
             MessageBoxResult rtn2 = MessageBox.Show("Before pressing this button, press the \"btnSetIRCmdSummaryBuff\" button in advance in group Step 4 to update the IR cmd summary if necessary. \nThis button will write the IR command summary in the library buffer \nto the flash memory of the IR module.\nAre you sure to proceed?\n"

@@ -134,13 +134,13 @@ namespace IrAPI_CSharpWPFDemo
             cboIrCmdNameArr.SelectedIndex = 0;
 
             int rtn = 0;
-            ushort currSN = 33;
+            ushort moduleIndex = (ushort)IR_API_Class.IRSearchModuleIndex.IR_712_MTCP;
             ushort[] summaryArr = new ushort[13];
             // Summary layout used throughout: index 0 is the device count, index 1 the total
             // command count, and indexes 2 to 12 the command count of devices 1 to 11. These
             // numbers must match the name tables below: 3 devices, 6 commands split 1 + 2 + 3.
             IrCmdSummaryArr[0] = summaryArr[0] = 3; IrCmdSummaryArr[1] = summaryArr[1] = 6; IrCmdSummaryArr[2] = summaryArr[2] = 1; IrCmdSummaryArr[3] = summaryArr[3] = 2; IrCmdSummaryArr[4] = summaryArr[4] = 3;
-            rtn = IR_API_Class.IR_SetIRCmdSummaryBuffer(currSN, summaryArr, (ushort)summaryArr.Length);
+            rtn = IR_API_Class.IR_SetIRCmdSummaryBuffer(moduleIndex, summaryArr, (ushort)summaryArr.Length);
             byte[] devNameArr = new byte[100];
             byte[] cmdArr = new byte[100];
             // Command serial numbers run on across devices, so device k's commands start after the
@@ -250,9 +250,9 @@ namespace IrAPI_CSharpWPFDemo
             }
             IR_API_Class.SearchRespEth module = new IR_API_Class.SearchRespEth();
             IR_API_Class.IR_EthGetSearchModuleInfo(index, ref module);
-            // The value 33 is the same identifier that btnChkModuleName_Click checks and that is
-            // passed as the serial argument to the summary calls.
-            txtModuleName_S.Text = module.ucModIndex == 33 ? "IR-712-MTCP" : "???";
+            // IR_712_MTCP is the same module index that btnChkModuleName_Click checks and that is
+            // passed as moduleIndex to the summary calls.
+            txtModuleName_S.Text = module.ucModIndex == (byte)IR_API_Class.IRSearchModuleIndex.IR_712_MTCP ? "IR-712-MTCP" : "???";
             switch (module.ucAddrType)
             {
                 case 0:
@@ -357,7 +357,7 @@ namespace IrAPI_CSharpWPFDemo
         {
             UInt16 retVal = 0;
             int rtn = IRAPI_Ns.IR_API_Class.IR_MUDP_ChkModuleName(socketHandle, ref retVal);
-            if (retVal == 33)
+            if (retVal == (ushort)IR_API_Class.IRSearchModuleIndex.IR_712_MTCP)
             {
                 txtModuleIndex.Text = "IR-712-MTCP";
             }
@@ -517,11 +517,11 @@ namespace IrAPI_CSharpWPFDemo
         private void btnGetIRCmdSummaryBuff_Click(object sender, RoutedEventArgs e)
         {
             int rtn = 0;
-            ushort currSN = 33;
+            ushort moduleIndex = (ushort)IR_API_Class.IRSearchModuleIndex.IR_712_MTCP;
             ushort[] summaryArr = new ushort[13];
             string msgStr = string.Empty;
 
-            rtn = IR_API_Class.IR_GetIRCmdSummaryBuffer(currSN, summaryArr, (ushort)summaryArr.Length);
+            rtn = IR_API_Class.IR_GetIRCmdSummaryBuffer(moduleIndex, summaryArr, (ushort)summaryArr.Length);
             for (int i = 0; i < summaryArr.Length; i++)
             {
                 if (i == (summaryArr.Length - 1))
@@ -560,7 +560,7 @@ namespace IrAPI_CSharpWPFDemo
         private void btnSetIRCmdSummaryBuff_Click(object sender, RoutedEventArgs e)
         {
             int rtn = 0;
-            ushort currSN = 33;
+            ushort moduleIndex = (ushort)IR_API_Class.IRSearchModuleIndex.IR_712_MTCP;
             ushort[] summaryArr = new ushort[13];
             string msgStr = string.Empty;
 
@@ -583,7 +583,7 @@ namespace IrAPI_CSharpWPFDemo
             summaryArr[11] = Convert.ToUInt16(txtIRCmdQtyDevice10.Text);
             summaryArr[12] = Convert.ToUInt16(txtIRCmdQtyDevice11.Text);
 
-            rtn = IR_API_Class.IR_SetIRCmdSummaryBuffer(currSN, summaryArr, (ushort)summaryArr.Length);
+            rtn = IR_API_Class.IR_SetIRCmdSummaryBuffer(moduleIndex, summaryArr, (ushort)summaryArr.Length);
             for (int i = 0; i < summaryArr.Length; i++)
             {
                 msgStr += (summaryArr[i]).ToString("X4") + " ";
@@ -759,9 +759,9 @@ namespace IrAPI_CSharpWPFDemo
 
         private void btnClearOneIRDataInLib_Click(object sender, RoutedEventArgs e)
         {
-            ushort SN = 33;
+            ushort moduleIndex = (ushort)IR_API_Class.IRSearchModuleIndex.IR_712_MTCP;
             int idx = cboIrCmdNameArr.SelectedIndex;
-            int rtn = IRAPI_Ns.IR_API_Class.IR_ClearOneIRLrnDataInAPI((ushort)(idx + 1), SN);
+            int rtn = IRAPI_Ns.IR_API_Class.IR_ClearOneIRLrnDataInAPI((ushort)(idx + 1), moduleIndex);
             if (rtn != 0)
             {
                 MessageBox.Show("IR_ClearOneIRLrnDataInAPI() return error code = " + rtn.ToString(), "IR_ClearOneIRLrnDataInAPI Error");
@@ -774,7 +774,7 @@ namespace IrAPI_CSharpWPFDemo
         private void btnSetIRCmdSummary_Click(object sender, RoutedEventArgs e)
         {
             int rtn = 0;
-            ushort SN = 33;
+            ushort moduleIndex = (ushort)IR_API_Class.IRSearchModuleIndex.IR_712_MTCP;
 
             // The Step 4 summary handler runs right after this confirmation. The module therefore
             // always receives whatever the Step 4 boxes hold at that moment.
@@ -784,7 +784,7 @@ namespace IrAPI_CSharpWPFDemo
             // Updates the library buffer from the Step 4 boxes before the module write, because
             // the module write sends the buffer's summary.
             btnSetIRCmdSummaryBuff_Click(sender,e);
-            rtn = IRAPI_Ns.IR_API_Class.IR_MUDP_SetIRCmdSummary(socketHandle, SN);
+            rtn = IRAPI_Ns.IR_API_Class.IR_MUDP_SetIRCmdSummary(socketHandle, moduleIndex);
             txtSetIRCmdSummaryRtn.Text = rtn.ToString();
         }
 
@@ -838,11 +838,11 @@ namespace IrAPI_CSharpWPFDemo
         private void btnGetIRCmdSummary_Click(object sender, RoutedEventArgs e)
         {
             int rtn = 0;
-            ushort SN = 33;
+            ushort moduleIndex = (ushort)IR_API_Class.IRSearchModuleIndex.IR_712_MTCP;
             ushort[] getArr = new ushort[13];
             string str = string.Empty;
 
-            rtn = IRAPI_Ns.IR_API_Class.IR_MUDP_GetIRCmdSummary(socketHandle, SN, getArr, (ushort)getArr.Length);
+            rtn = IRAPI_Ns.IR_API_Class.IR_MUDP_GetIRCmdSummary(socketHandle, moduleIndex, getArr, (ushort)getArr.Length);
             for (int i = 0; i < getArr.Length; i++)
             {
                 if (i == (getArr.Length - 1))

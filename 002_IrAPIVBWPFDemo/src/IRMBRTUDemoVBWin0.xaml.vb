@@ -48,7 +48,7 @@ Partial Public Class IRMBRTUDemoVBWin0
     Private Sub Window_Loaded(sender As Object, e As RoutedEventArgs)
         Dim i As Integer
         Dim ret As Integer
-        Dim Qty As UShort
+        Dim moduleIndex As UShort
         Dim irCmdQtyArr() As UShort
         Dim devNameArr() As Byte
         Dim cmdNameArr() As Byte
@@ -180,7 +180,7 @@ Partial Public Class IRMBRTUDemoVBWin0
         cboIrCmdNameArr.SelectedIndex = 0
 
         ret = 0
-        Qty = 1
+        moduleIndex = 1
         ' 3 devices: 6 ir commands; Device1: 1 command, Device2: 2 commands, Device3: 3 commands
         ReDim irCmdQtyArr(12)   ' (0 to 12)
         irCmdQtyArr(0) = 3
@@ -196,7 +196,7 @@ Partial Public Class IRMBRTUDemoVBWin0
         IrCmdSummaryArr(4) = irCmdQtyArr(4)
 
 
-        ret = IR_API_Class.IR_SetIRCmdSummaryBuffer(Qty, irCmdQtyArr, CType(irCmdQtyArr.Length, UShort))
+        ret = IR_API_Class.IR_SetIRCmdSummaryBuffer(moduleIndex, irCmdQtyArr, CType(irCmdQtyArr.Length, UShort))
 
 
         ' Then, set the device and IR cmd names according to the IR cmd quantity
@@ -565,18 +565,18 @@ Partial Public Class IRMBRTUDemoVBWin0
 
     Private Sub btnGetIRCmdSummaryBuff_Click(sender As Object, e As RoutedEventArgs)
         Dim ret As Integer
-        Dim Qty As UShort
+        Dim moduleIndex As UShort
         Dim irCmdQtyArr() As UShort
         Dim Msg As String
         Dim i As Integer
 
 
         ret = 0
-        Qty = 1
+        moduleIndex = 1
         ReDim irCmdQtyArr(12)   ' (0 to 12)
 
         Msg = String.Empty
-        ret = IR_API_Class.IR_GetIRCmdSummaryBuffer(Qty, irCmdQtyArr, CType(irCmdQtyArr.Length, UShort))
+        ret = IR_API_Class.IR_GetIRCmdSummaryBuffer(moduleIndex, irCmdQtyArr, CType(irCmdQtyArr.Length, UShort))
 
         ' All 13 entries are shown joined with "-" and copied into IrCmdSummaryArr for later
         ' device and command lookups.
@@ -612,14 +612,14 @@ Partial Public Class IRMBRTUDemoVBWin0
 
     Private Sub btnSetIRCmdSummaryBuff_Click(sender As Object, e As RoutedEventArgs)
         Dim ret As Integer
-        Dim Qty As UShort
+        Dim moduleIndex As UShort
         Dim irCmdQtyArr() As UShort
         Dim strData As String
         Dim i As Integer
 
 
         ret = 0
-        Qty = 1
+        moduleIndex = 1
         ReDim irCmdQtyArr(12)   ' (0 to 12)
 
         strData = String.Empty
@@ -640,7 +640,7 @@ Partial Public Class IRMBRTUDemoVBWin0
         irCmdQtyArr(11) = UShort.Parse(txtIRCmdQtyDevice10.Text)
         irCmdQtyArr(12) = UShort.Parse(txtIRCmdQtyDevice11.Text)
 
-        ret = IR_API_Class.IR_SetIRCmdSummaryBuffer(Qty, irCmdQtyArr, CType(irCmdQtyArr.Length, UShort))
+        ret = IR_API_Class.IR_SetIRCmdSummaryBuffer(moduleIndex, irCmdQtyArr, CType(irCmdQtyArr.Length, UShort))
 
 
         For i = 0 To irCmdQtyArr.Length - 1
@@ -972,11 +972,11 @@ Partial Public Class IRMBRTUDemoVBWin0
     Private Sub btnClearOneIRDataInLib_Click(sender As Object, e As RoutedEventArgs)
         Dim ret As Integer
         Dim SelectIdx As Integer
-        Dim btnStatus As UShort = 1
+        Dim moduleIndex As UShort = 1
 
         SelectIdx = cboIrCmdNameArr.SelectedIndex
 
-        ret = IR_API_Class.IR_ClearOneIRLrnDataInAPI(CType(SelectIdx + 1, UShort), btnStatus)
+        ret = IR_API_Class.IR_ClearOneIRLrnDataInAPI(CType(SelectIdx + 1, UShort), moduleIndex)
 
         If ret <> 0 Then
             MessageBox.Show("IR_ClearOneIRLrnDataInAPI() return error code = " & ret.ToString, "IR_ClearOneIRLrnDataInAPI Error")
@@ -1005,11 +1005,11 @@ Partial Public Class IRMBRTUDemoVBWin0
 
     Private Sub btnSetIRCmdSummary_Click(sender As Object, e As RoutedEventArgs)
         Dim ret As Integer
-        Dim Qty As UShort
+        Dim moduleIndex As UShort
         Dim irCmdQtyArr() As UShort
 
         ret = 0
-        Qty = 1
+        moduleIndex = 1
         ReDim irCmdQtyArr(12)   ' (0 to 12)
 
         Dim messageBoxResult As MessageBoxResult = MessageBox.Show("Before pressing this button, press the ""btnSetIRCmdSummaryBuff"" button in advance in group Step 4 to update the IR cmd summary if necessary. " & vbCrLf & "This button will write the IR command summary in the library buffer" & vbCrLf & "to the flash memory of the IR module." & vbCrLf & "Are you sure to proceed?" & vbCrLf, "Warning", System.Windows.MessageBoxButton.YesNo, System.Windows.MessageBoxImage.Exclamation)
@@ -1022,7 +1022,7 @@ Partial Public Class IRMBRTUDemoVBWin0
         ' those boxes show rather than an older buffer state.
         btnSetIRCmdSummaryBuff_Click(sender, e)
 
-        ret = IR_API_Class.IR_SetIRCmdSummary(_comPortNo, _mbID, Qty)
+        ret = IR_API_Class.IR_SetIRCmdSummary(_comPortNo, _mbID, moduleIndex)
         txtSetIRCmdSummaryRtn.Text = ret.ToString
     End Sub
 
@@ -1071,19 +1071,19 @@ Partial Public Class IRMBRTUDemoVBWin0
 
     Private Sub btnGetIRCmdSummary_Click(sender As Object, e As RoutedEventArgs)
         Dim ret As Integer
-        Dim Qty As Integer
+        Dim moduleIndex As UShort
         Dim irCmdQtyArr() As UShort
         Dim Msg As String
         Dim i As Integer
 
         ret = 0
-        Qty = 1
+        moduleIndex = 1
         ReDim irCmdQtyArr(12)   ' (0 to 12)
 
         Msg = String.Empty
         ' IrCmdSummaryArr and the totals change only when the call returns 0, so a failed read
         ' leaves the previous summary in use.
-        ret = IR_API_Class.IR_GetIRCmdSummary(_comPortNo, _mbID, CType(Qty, UShort), irCmdQtyArr, CType(irCmdQtyArr.Length, UShort))
+        ret = IR_API_Class.IR_GetIRCmdSummary(_comPortNo, _mbID, moduleIndex, irCmdQtyArr, CType(irCmdQtyArr.Length, UShort))
 
         txtGetIRCmdSummaryRtn.Text = ret.ToString
         If ret = 0 Then

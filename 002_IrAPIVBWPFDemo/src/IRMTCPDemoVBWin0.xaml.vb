@@ -128,7 +128,7 @@ Partial Public Class IRMTCPDemoVBWin0
         cboIrCmdNameArr.SelectedIndex = 0
 
         Dim retVal As Integer = 0
-        Dim deviceType As UShort = &H21
+        Dim moduleIndex As UShort = IRSearchModuleIndex.IR_712_MTCP
         ' The summary layout used throughout is: element 0 is the device qty, element 1 the total
         ' command qty, and elements 2 to 12 the command count of devices 1 to 11, hence the length
         ' of 13.
@@ -149,7 +149,7 @@ Partial Public Class IRMTCPDemoVBWin0
 
         ' This seeds the library buffer with the demo summary, so the command numbers named below
         ' have slots.
-        retVal = IR_SetIRCmdSummaryBuffer(deviceType, cmdSummaryArr, cmdSummaryArrLength)
+        retVal = IR_SetIRCmdSummaryBuffer(moduleIndex, cmdSummaryArr, cmdSummaryArrLength)
 
         'Set Device Cmd Name
         Dim devNameLibBufLen As UShort = 100
@@ -279,9 +279,9 @@ Partial Public Class IRMTCPDemoVBWin0
         myResp = New SearchRespEth
         IR_EthGetSearchModuleInfo(moduleIndex, myResp)
 
-        ' &H21 is the code this file treats as IR-712-MTCP everywhere, and any other code shows
-        ' "???".
-        txtModuleName_S.Text = If(myResp.ucModIndex = &H21, "IR-712-MTCP", "???")
+        ' IR_712_MTCP is the code this file treats as IR-712-MTCP everywhere, and any other code
+        ' shows "???".
+        txtModuleName_S.Text = If(myResp.ucModIndex = IRSearchModuleIndex.IR_712_MTCP, "IR-712-MTCP", "???")
 
         Select Case myResp.ucAddrType
             Case 0
@@ -426,8 +426,8 @@ Partial Public Class IRMTCPDemoVBWin0
         Dim retCode As Integer = 0
         Dim moduleInd As UShort = 0
         retCode = IR_MTCP_ChkModuleName(socketHandle, moduleInd)
-        ' The box is written only for &H21, and any other answer leaves the previous text.
-        If moduleInd = &H21 Then
+        ' The box is written only for IR_712_MTCP, and any other answer leaves the previous text.
+        If moduleInd = IRSearchModuleIndex.IR_712_MTCP Then
             txtModuleIndex.Text = "IR-712-MTCP"
         End If
     End Sub
@@ -595,14 +595,14 @@ Partial Public Class IRMTCPDemoVBWin0
     Private Sub btnGetIRCmdSummaryBuff_Click(sender As Object, e As RoutedEventArgs)
 
         Dim retVal As Integer = 0
-        Dim deviceType As UShort = &H21
+        Dim moduleIndex As UShort = IRSearchModuleIndex.IR_712_MTCP
         Dim cmdSummaryArrLength As UShort = 13
         Dim cmdSummaryArr(cmdSummaryArrLength - 1) As UShort
         Dim returnStr As String = String.Empty
 
         ' All 13 elements are copied into IrCmdSummaryArr, which the device and command combos
         ' rely on.
-        retVal = IR_GetIRCmdSummaryBuffer(deviceType, cmdSummaryArr, cmdSummaryArr.Length)
+        retVal = IR_GetIRCmdSummaryBuffer(moduleIndex, cmdSummaryArr, cmdSummaryArr.Length)
         For i As Integer = 0 To cmdSummaryArr.Length - 1
             If (i = cmdSummaryArr.Length - 1) Then
                 returnStr = returnStr & cmdSummaryArr(i).ToString
@@ -639,7 +639,7 @@ Partial Public Class IRMTCPDemoVBWin0
     Private Sub btnSetIRCmdSummaryBuff_Click(sender As Object, e As RoutedEventArgs)
 
         Dim retVal As Integer = 0
-        Dim deviceType As UShort = &H21
+        Dim moduleIndex As UShort = IRSearchModuleIndex.IR_712_MTCP
         Dim cmdSummaryArrLength As UShort = 13
         Dim cmdSummaryArr(cmdSummaryArrLength - 1) As UShort
         Dim returnStr As String = String.Empty
@@ -664,7 +664,7 @@ Partial Public Class IRMTCPDemoVBWin0
         cmdSummaryArr(11) = UShort.Parse(txtIRCmdQtyDevice10.Text)
         cmdSummaryArr(12) = UShort.Parse(txtIRCmdQtyDevice11.Text)
 
-        retVal = IR_SetIRCmdSummaryBuffer(deviceType, cmdSummaryArr, cmdSummaryArr.Length)
+        retVal = IR_SetIRCmdSummaryBuffer(moduleIndex, cmdSummaryArr, cmdSummaryArr.Length)
         For i As Integer = 0 To cmdSummaryArr.Length - 1
             returnStr = returnStr & cmdSummaryArr(i).ToString("X4") & " "
             '------save the history qty
@@ -809,7 +809,7 @@ Partial Public Class IRMTCPDemoVBWin0
 
         Dim retValue As Integer = 0
 
-        Dim moduleIndex As UShort = &H21
+        Dim moduleIndex As UShort = IRSearchModuleIndex.IR_712_MTCP
         Dim CmdNo As Integer = cboIrCmdNameArr.SelectedIndex
 
         retValue = IR_ClearOneIRLrnDataInAPI(CmdNo + 1, moduleIndex)
@@ -824,13 +824,13 @@ Partial Public Class IRMTCPDemoVBWin0
     Private Sub btnGetIRCmdSummary_Click(sender As Object, e As RoutedEventArgs)
 
         Dim retVal As Integer = 0
-        Dim deviceType As UShort = &H21
+        Dim moduleIndex As UShort = IRSearchModuleIndex.IR_712_MTCP
         Dim cmdDevSeq As UShort() = New UShort(12) {}
         Dim devQty As UShort() = New UShort(12) {}
         Dim cmdQty As UShort() = New UShort(12) {}
         Dim returnStr As String = String.Empty
 
-        retVal = IR_MTCP_GetIRCmdSummary(socketHandle, deviceType, cmdDevSeq, cmdDevSeq.Length)
+        retVal = IR_MTCP_GetIRCmdSummary(socketHandle, moduleIndex, cmdDevSeq, cmdDevSeq.Length)
         For i As Integer = 0 To cmdDevSeq.Length - 1
             If (i = cmdDevSeq.Length - 1) Then
                 returnStr = returnStr & cmdDevSeq(i).ToString
@@ -853,7 +853,7 @@ Partial Public Class IRMTCPDemoVBWin0
     Private Sub btnSetIRCmdSummary_Click(sender As Object, e As RoutedEventArgs)
 
         Dim retVal As Integer = 0
-        Dim deviceType As UShort = &H21
+        Dim moduleIndex As UShort = IRSearchModuleIndex.IR_712_MTCP
         Dim cmdDevSeqNew As UShort() = New UShort(12) {}
         Dim mbRet As MessageBoxResult
         mbRet = MessageBox.Show("Before pressing this button, press the ""btnSetIRCmdSummaryBuff"" button in advance in group Step 4 to update the IR cmd summary if necessary. " + vbCrLf +
@@ -871,7 +871,7 @@ Partial Public Class IRMTCPDemoVBWin0
         ' empty or negative.
         btnSetIRCmdSummaryBuff_Click(sender, e)
 
-        retVal = IR_MTCP_SetIRCmdSummary(socketHandle, deviceType)
+        retVal = IR_MTCP_SetIRCmdSummary(socketHandle, moduleIndex)
         Me.txtSetIRCmdSummaryRtn.Text = retVal.ToString
 
     End Sub

@@ -124,7 +124,7 @@ Partial Public Class IRMUDPDemoVBWin0
         'Add IR cmd name to the others of the IR library buffer
         Dim rtn As Integer = 0
         'Set_IRCmd_Summary
-        Dim ir_mod_addr1 As UShort = 33 '0x0021
+        Dim moduleIndex As UShort = IR_API_Class.IRSearchModuleIndex.IR_712_MTCP
         Dim dataNum As Integer = 13
         ' The word layout is: index 0 holds the device count, index 1 the total command count, and
         ' indexes 2 to 12 the count for each of the 11 devices. Slots that are not set stay 0.
@@ -148,7 +148,7 @@ Partial Public Class IRMUDPDemoVBWin0
         dataArr(4) = 3
         IrCmdSummaryArr(4) = 3
 
-        rtn = IR_API_Class.IR_SetIRCmdSummaryBuffer(ir_mod_addr1, dataArr, dataArr.Length)
+        rtn = IR_API_Class.IR_SetIRCmdSummaryBuffer(moduleIndex, dataArr, dataArr.Length)
 
         Dim ir_cmdDevName(99) As Byte
         Dim ir_cmdName(99) As Byte
@@ -260,9 +260,9 @@ Partial Public Class IRMUDPDemoVBWin0
         End If
         Dim date_EthRespSearch As IR_API_Class.SearchRespEth = New IR_API_Class.SearchRespEth
         IR_API_Class.IR_EthGetSearchModuleInfo(moduleIndex, date_EthRespSearch)
-        ' 33 (0x0021) is the module code also tested by the name check and passed as the module
-        ' address to the summary calls.
-        txtModuleName_S.Text = If(date_EthRespSearch.ucModIndex = 33, "IR-712-MTCP", "???")
+        ' IR_712_MTCP (33) is the module code also tested by the name check and passed as the
+        ' module index to the summary calls.
+        txtModuleName_S.Text = If(date_EthRespSearch.ucModIndex = IR_API_Class.IRSearchModuleIndex.IR_712_MTCP, "IR-712-MTCP", "???")
 
         Select Case date_EthRespSearch.ucAddrType
             Case 0
@@ -348,7 +348,7 @@ Partial Public Class IRMUDPDemoVBWin0
     Private Sub btnChkModuleName_Click(ByVal sender As Object, ByVal e As RoutedEventArgs)
         Dim modName As UShort = 0
         Dim rtn As Integer = IR_API_Class.IR_MUDP_ChkModuleName(socketHandle, modName)
-        If modName = 33 Then txtModuleIndex.Text = "IR-712-MTCP"
+        If modName = IR_API_Class.IRSearchModuleIndex.IR_712_MTCP Then txtModuleIndex.Text = "IR-712-MTCP"
     End Sub
 
     Private Sub btnUDPNew_Click(ByVal sender As Object, ByVal e As RoutedEventArgs)
@@ -550,14 +550,14 @@ Partial Public Class IRMUDPDemoVBWin0
 
     Private Sub btnGetIRCmdSummaryBuff_Click(ByVal sender As Object, ByVal e As RoutedEventArgs)
         Dim rtn As Integer = 0
-        Dim ir_mod_addr1 As UShort = 33 '0x0021
+        Dim moduleIndex As UShort = IR_API_Class.IRSearchModuleIndex.IR_712_MTCP
         Dim dataNum As Integer = 13
         Dim dataArr(dataNum - 1) As UShort '1st byte is the qty of device: 1~9, 2nd byte is the qty of total ir cmd: 1~512
                                         '3rd~11th bytes are the qty of cmd in the device: 1~512, not used are set to zero.
         Dim strMsg As String = String.Empty
         ' Reads the library buffer, not the module, into the 13-word layout, and mirrors it into
         ' IrCmdSummaryArr.
-        rtn = IR_API_Class.IR_GetIRCmdSummaryBuffer(ir_mod_addr1, dataArr, dataArr.Length)
+        rtn = IR_API_Class.IR_GetIRCmdSummaryBuffer(moduleIndex, dataArr, dataArr.Length)
 
         For i As Integer = 0 To (dataArr.Length - 1)
             If (i = dataArr.Length - 1) Then
@@ -589,7 +589,7 @@ Partial Public Class IRMUDPDemoVBWin0
 
     Private Sub btnSetIRCmdSummaryBuff_Click(ByVal sender As Object, ByVal e As RoutedEventArgs)
         Dim rtn As Integer = 0
-        Dim ir_mod_addr As UShort = 33 '0x0021
+        Dim moduleIndex As UShort = IR_API_Class.IRSearchModuleIndex.IR_712_MTCP
         Dim dataNum As Integer = 13
         Dim dataArr(dataNum - 1) As UShort '1st byte is the qty of device: 1~9, 2nd byte is the qty of total ir cmd: 1~512
                                         '3rd~11th bytes are the qty of cmd in the device: 1~512, not used are set to zero.
@@ -613,7 +613,7 @@ Partial Public Class IRMUDPDemoVBWin0
         dataArr(11) = UShort.Parse(txtIRCmdQtyDevice10.Text)
         dataArr(12) = UShort.Parse(txtIRCmdQtyDevice11.Text)
 
-        rtn = IR_API_Class.IR_SetIRCmdSummaryBuffer(ir_mod_addr, dataArr, dataArr.Length)
+        rtn = IR_API_Class.IR_SetIRCmdSummaryBuffer(moduleIndex, dataArr, dataArr.Length)
 
         For i As Integer = 0 To (dataArr.Length - 1)
             strMsg = strMsg & dataArr(i).ToString("X4") + " "
@@ -728,11 +728,11 @@ Partial Public Class IRMUDPDemoVBWin0
     End Sub
 
     Private Sub btnClearOneIRDataInLib_Click(ByVal sender As Object, ByVal e As RoutedEventArgs)
-        Dim ir_mod_addr As UShort = 33 '0x0021
+        Dim moduleIndex As UShort = IR_API_Class.IRSearchModuleIndex.IR_712_MTCP
         Dim IrCmdIndex As Integer = cboIrCmdNameArr.SelectedIndex()
         ' Clears the data only in the library. The rectangle is refreshed afterwards so it
         ' reflects the removal.
-        Dim rtn As Integer = IR_API_Class.IR_ClearOneIRLrnDataInAPI(IrCmdIndex + 1, ir_mod_addr)
+        Dim rtn As Integer = IR_API_Class.IR_ClearOneIRLrnDataInAPI(IrCmdIndex + 1, moduleIndex)
         If rtn <> 0 Then
             MessageBox.Show("IR_ClearOneIRLrnDataInAPI() return error code = " + rtn.ToString(), "IR_ClearOneIRLrnDataInAPI Error")
         End If
@@ -743,7 +743,7 @@ Partial Public Class IRMUDPDemoVBWin0
 
     Private Sub btnGetIRCmdSummary_Click(ByVal sender As Object, ByVal e As RoutedEventArgs)
         Dim rtn As Integer = 0
-        Dim ir_mod_addr As UShort = 33 '0x0021
+        Dim moduleIndex As UShort = IR_API_Class.IRSearchModuleIndex.IR_712_MTCP
         Dim dataNum As Integer = 13
         Dim dataArr(dataNum - 1) As UShort '1st byte is the qty of device: 1~9, 2nd byte is the qty of total ir cmd: 1~512
                                         '3rd~11th bytes are the qty of cmd in the device: 1~512, not used are set to zero.
@@ -753,7 +753,7 @@ Partial Public Class IRMUDPDemoVBWin0
                                           '3rd~11th bytes are the qty of cmd in the device: 1~512, not used are set to zero.
         Dim strMsg As String = String.Empty
 
-        rtn = IR_API_Class.IR_MUDP_GetIRCmdSummary(socketHandle, ir_mod_addr, dataArr, dataArr.Length)
+        rtn = IR_API_Class.IR_MUDP_GetIRCmdSummary(socketHandle, moduleIndex, dataArr, dataArr.Length)
         For i As Integer = 0 To (dataArr.Length - 1)
             If (i = dataArr.Length - 1) Then
                 strMsg = strMsg & dataArr(i).ToString()
@@ -771,7 +771,7 @@ Partial Public Class IRMUDPDemoVBWin0
 
     Private Sub btnSetIRCmdSummary_Click(ByVal sender As Object, ByVal e As RoutedEventArgs)
         Dim rtn As Integer = 0
-        Dim ir_mod_addr As UShort = 33 '0x0021
+        Dim moduleIndex As UShort = IR_API_Class.IRSearchModuleIndex.IR_712_MTCP
         Dim dataNum As Integer = 13
         Dim dataArr(dataNum - 1) As UShort '1st byte is the qty of device: 1~9, 2nd byte is the qty of total ir cmd: 1~512
                                         '3rd~11th bytes are the qty of cmd in the device: 1~512, not used are set to zero.
@@ -790,7 +790,7 @@ Partial Public Class IRMUDPDemoVBWin0
         ' Rebuilds the library buffer from the Step 4 boxes before the write, so edits there reach
         ' flash. An empty box makes the parse throw before anything is written.
         btnSetIRCmdSummaryBuff_Click(sender, e)
-        rtn = IR_API_Class.IR_MUDP_SetIRCmdSummary(socketHandle, ir_mod_addr)
+        rtn = IR_API_Class.IR_MUDP_SetIRCmdSummary(socketHandle, moduleIndex)
         txtSetIRCmdSummaryRtn.Text = rtn.ToString()
     End Sub
 
