@@ -24,9 +24,9 @@ namespace IrAPI_CSharpWPFDemo
 
         private byte _comPortNo = 6;
         private UInt32 _baudRate = 115200;
-        private byte _baudRateIndex = 10;
+        private byte _baudRateIndex = (byte)IR_API_Class.FRAME.BAUDRATE_INDEX.BRATE_115200;
         private byte _databits = 8;
-        private byte _parity = 0;
+        private byte _parity = (byte)IR_API_Class.FRAME.PARITY_DEF.PARITY_NONE;
         private byte _stopbitsIndex = 0;
         private byte _mbID = 1;
 

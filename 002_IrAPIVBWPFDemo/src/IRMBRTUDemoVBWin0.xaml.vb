@@ -12,9 +12,9 @@ Partial Public Class IRMBRTUDemoVBWin0
     ''' </summary>
     Private _comPortNo As Byte = Convert.ToByte(6)
     Private _baudRate As UInteger = 115200
-    Private _baudRateIndex As Byte = Convert.ToByte(10)
+    Private _baudRateIndex As Byte = IR_API_Class.FRAME.BAUDRATE_INDEX.BRATE_115200
     Private _databits As Byte = Convert.ToByte(8)
-    Private _parity As Byte = Convert.ToByte(0)
+    Private _parity As Byte = IR_API_Class.FRAME.PARITY_DEF.PARITY_NONE
     Private _stopbitsIndex As Byte = Convert.ToByte(0)
     Private _mbID As Byte = Convert.ToByte(1)
 
@@ -298,22 +298,22 @@ Partial Public Class IRMBRTUDemoVBWin0
         Select Case cboBaudRate.SelectedIndex
             Case 0
                 _baudRate = 9600
-                _baudRateIndex = 6
+                _baudRateIndex = IR_API_Class.FRAME.BAUDRATE_INDEX.BRATE_9600
             Case 1
                 _baudRate = 19200
-                _baudRateIndex = 7
+                _baudRateIndex = IR_API_Class.FRAME.BAUDRATE_INDEX.BRATE_19200
             Case 2
                 _baudRate = 38400
-                _baudRateIndex = 8
+                _baudRateIndex = IR_API_Class.FRAME.BAUDRATE_INDEX.BRATE_38400
             Case 3
                 _baudRate = 57600
-                _baudRateIndex = 9
+                _baudRateIndex = IR_API_Class.FRAME.BAUDRATE_INDEX.BRATE_57600
             Case 4
                 _baudRate = 115200
-                _baudRateIndex = 10
+                _baudRateIndex = IR_API_Class.FRAME.BAUDRATE_INDEX.BRATE_115200
             Case Else
                 _baudRate = 115200
-                _baudRateIndex = 10
+                _baudRateIndex = IR_API_Class.FRAME.BAUDRATE_INDEX.BRATE_115200
         End Select
 
 
@@ -326,23 +326,23 @@ Partial Public Class IRMBRTUDemoVBWin0
 
         Select Case cboParity.SelectedIndex
             Case 0
-                _parity = 0
+                _parity = IR_API_Class.FRAME.PARITY_DEF.PARITY_NONE
             Case 1
-                _parity = 1
+                _parity = IR_API_Class.FRAME.PARITY_DEF.PARITY_ODD
             Case 2
-                _parity = 2
+                _parity = IR_API_Class.FRAME.PARITY_DEF.PARITY_EVEN
             Case Else
-                _parity = 0
+                _parity = IR_API_Class.FRAME.PARITY_DEF.PARITY_NONE
         End Select
 
         ' The value passed is the stop-bit count (1 or 2), not the list index.
         Select Case cboStopBits.SelectedIndex
             Case 0
-                _stopbitsIndex = 1
+                _stopbitsIndex = IR_API_Class.FRAME.STOPBITS_INDEX.STOPBITS_1
             Case 1
-                _stopbitsIndex = 2
+                _stopbitsIndex = IR_API_Class.FRAME.STOPBITS_INDEX.STOPBITS_2
             Case Else
-                _stopbitsIndex = 1
+                _stopbitsIndex = IR_API_Class.FRAME.STOPBITS_INDEX.STOPBITS_1
         End Select
 
         ' Byte.Parse on the list text; the list only holds 1–247, the Modbus RTU slave address
@@ -401,15 +401,15 @@ Partial Public Class IRMBRTUDemoVBWin0
         txtGetBasicSet.Text = ret.ToString
         If ret = 0 Then
             Select Case stBaseSetParams.ucBaudrateIndex
-                Case 6
+                Case IR_API_Class.FRAME.BAUDRATE_INDEX.BRATE_9600
                     cboBaudRate_GS.SelectedIndex = 0
-                Case 7
+                Case IR_API_Class.FRAME.BAUDRATE_INDEX.BRATE_19200
                     cboBaudRate_GS.SelectedIndex = 1
-                Case 8
+                Case IR_API_Class.FRAME.BAUDRATE_INDEX.BRATE_38400
                     cboBaudRate_GS.SelectedIndex = 2
-                Case 9
+                Case IR_API_Class.FRAME.BAUDRATE_INDEX.BRATE_57600
                     cboBaudRate_GS.SelectedIndex = 3
-                Case 10
+                Case IR_API_Class.FRAME.BAUDRATE_INDEX.BRATE_115200
                     cboBaudRate_GS.SelectedIndex = 4
                 Case Else
                     cboBaudRate_GS.SelectedIndex = 4
@@ -423,20 +423,20 @@ Partial Public Class IRMBRTUDemoVBWin0
             End Select
 
             Select Case stBaseSetParams.ucParity
-                Case 0
+                Case IR_API_Class.FRAME.PARITY_DEF.PARITY_NONE
                     cboParity_GS.SelectedIndex = 0
-                Case 1
+                Case IR_API_Class.FRAME.PARITY_DEF.PARITY_ODD
                     cboParity_GS.SelectedIndex = 1
-                Case 2
+                Case IR_API_Class.FRAME.PARITY_DEF.PARITY_EVEN
                     cboParity_GS.SelectedIndex = 2
                 Case Else
                     cboParity_GS.SelectedIndex = 0
             End Select
 
             Select Case stBaseSetParams.ucStop
-                Case 1
+                Case IR_API_Class.FRAME.STOPBITS_INDEX.STOPBITS_1
                     cboStopBits_GS.SelectedIndex = 0
-                Case 2
+                Case IR_API_Class.FRAME.STOPBITS_INDEX.STOPBITS_2
                     cboStopBits_GS.SelectedIndex = 1
                 Case Else
                     cboStopBits_GS.SelectedIndex = 0
@@ -463,17 +463,17 @@ Partial Public Class IRMBRTUDemoVBWin0
 
         Select Case cboBaudRate_GS.SelectedIndex
             Case 0
-                _baudRateIndex = 6
+                _baudRateIndex = IR_API_Class.FRAME.BAUDRATE_INDEX.BRATE_9600
             Case 1
-                _baudRateIndex = 7
+                _baudRateIndex = IR_API_Class.FRAME.BAUDRATE_INDEX.BRATE_19200
             Case 2
-                _baudRateIndex = 8
+                _baudRateIndex = IR_API_Class.FRAME.BAUDRATE_INDEX.BRATE_38400
             Case 3
-                _baudRateIndex = 9
+                _baudRateIndex = IR_API_Class.FRAME.BAUDRATE_INDEX.BRATE_57600
             Case 4
-                _baudRateIndex = 10
+                _baudRateIndex = IR_API_Class.FRAME.BAUDRATE_INDEX.BRATE_115200
             Case Else
-                _baudRateIndex = 10
+                _baudRateIndex = IR_API_Class.FRAME.BAUDRATE_INDEX.BRATE_115200
         End Select
 
 
@@ -486,22 +486,22 @@ Partial Public Class IRMBRTUDemoVBWin0
 
         Select Case cboParity_GS.SelectedIndex
             Case 0
-                _parity = 0
+                _parity = IR_API_Class.FRAME.PARITY_DEF.PARITY_NONE
             Case 1
-                _parity = 1
+                _parity = IR_API_Class.FRAME.PARITY_DEF.PARITY_ODD
             Case 2
-                _parity = 2
+                _parity = IR_API_Class.FRAME.PARITY_DEF.PARITY_EVEN
             Case Else
-                _parity = 0
+                _parity = IR_API_Class.FRAME.PARITY_DEF.PARITY_NONE
         End Select
 
         Select Case cboStopBits_GS.SelectedIndex
             Case 0
-                _stopbitsIndex = 1
+                _stopbitsIndex = IR_API_Class.FRAME.STOPBITS_INDEX.STOPBITS_1
             Case 1
-                _stopbitsIndex = 2
+                _stopbitsIndex = IR_API_Class.FRAME.STOPBITS_INDEX.STOPBITS_2
             Case Else
-                _stopbitsIndex = 1
+                _stopbitsIndex = IR_API_Class.FRAME.STOPBITS_INDEX.STOPBITS_1
         End Select
 
         Dim newID As Byte = Byte.Parse(cboMBNetID2_GS.Text)
