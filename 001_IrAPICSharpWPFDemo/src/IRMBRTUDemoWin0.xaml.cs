@@ -194,11 +194,11 @@ namespace IrAPI_CSharpWPFDemo
             // Each value is stored both in the array sent to the library buffer and in the local
             // copy, so the device-to-command offset math has counts before any summary is read
             // back.
-            IrCmdSummaryArr[0] = (int)(dataArr[0] = 3);
-            IrCmdSummaryArr[1] = (int)(dataArr[1] = 6);
-            IrCmdSummaryArr[2] = (int)(dataArr[2] = 1);
-            IrCmdSummaryArr[3] = (int)(dataArr[3] = 2);
-            IrCmdSummaryArr[4] = (int)(dataArr[4] = 3);
+            IrCmdSummaryArr[0] = dataArr[0] = 3;
+            IrCmdSummaryArr[1] = dataArr[1] = 6;
+            IrCmdSummaryArr[2] = dataArr[2] = 1;
+            IrCmdSummaryArr[3] = dataArr[3] = 2;
+            IrCmdSummaryArr[4] = dataArr[4] = 3;
             retCode = IR_API_Class.IR_SetIRCmdSummaryBuffer(moduleIndex, dataArr, (UInt16)dataArr.Length);
 
             byte[] dev;
@@ -788,7 +788,7 @@ namespace IrAPI_CSharpWPFDemo
         {
             // The command number is the name combo index + 1. The output channel mask comes from
             // IROutputChArr.
-            int retCode = IR_API_Class.IR_RunCommand(_comPortNo, _mbID, (ushort)(cboIrCmdNameArr.SelectedIndex + 1), IROutputChArr[(cboIROutputCh.SelectedIndex)]);
+            int retCode = IR_API_Class.IR_RunCommand(_comPortNo, _mbID, (ushort)(cboIrCmdNameArr.SelectedIndex + 1), IROutputChArr[cboIROutputCh.SelectedIndex]);
             if (retCode != 0)
             {
                 MessageBox.Show("Error in calling IR_RunCommand()", "Error");
@@ -814,7 +814,6 @@ namespace IrAPI_CSharpWPFDemo
         {
             int retCode = 0;
             UInt16 moduleIndex = 1;
-            UInt16[] dataArr = new UInt16[13];
             MessageBoxResult result = MessageBox.Show("Before pressing this button, press the \"btnSetIRCmdSummaryBuff\" button in advance in group Step 4 to update the IR cmd summary if necessary. \nThis button will write the IR command summary in the library buffer \nto the flash memory of the IR module.\nAre you sure to proceed?\n", "Warning", MessageBoxButton.YesNo, MessageBoxImage.Exclamation);
             if (result == MessageBoxResult.No)
             {
@@ -962,8 +961,6 @@ namespace IrAPI_CSharpWPFDemo
         /// </summary>
         private void txtIRCmdQtyDevice1_TextChanged(object sender, TextChangedEventArgs e)
         {
-            TextBox txtbox = sender as TextBox;
-
             int totalQty = 0;
             int integer = 0;
             int deviceQty = 0;

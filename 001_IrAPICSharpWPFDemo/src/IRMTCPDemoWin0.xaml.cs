@@ -149,15 +149,15 @@ namespace IrAPI_CSharpWPFDemo
             // devices at most, which is why deviceNameArr holds 11 entries and the per-device text
             // boxes stop at 11.
             ushort[] dataArr = new ushort[1 + 1 + 11];
-            dataArr[0] = (ushort)3;
+            dataArr[0] = 3;
             IrCmdSummaryArr[0] = 3;     //Total devices
-            dataArr[1] = (ushort)6;
+            dataArr[1] = 6;
             IrCmdSummaryArr[1] = 6;     //Total IR commands
-            dataArr[2] = (ushort)1;
+            dataArr[2] = 1;
             IrCmdSummaryArr[2] = 1; //TV qty
-            dataArr[3] = (ushort)2;
+            dataArr[3] = 2;
             IrCmdSummaryArr[3] = 2; //AV qty
-            dataArr[4] = (ushort)3;
+            dataArr[4] = 3;
             IrCmdSummaryArr[4] = 3;     //A/C qty
             rtn = IR_API_Class.IR_SetIRCmdSummaryBuffer(moduleIndex, dataArr, (ushort) dataArr.Length);
 
@@ -297,8 +297,8 @@ namespace IrAPI_CSharpWPFDemo
 
             switch (respData.ucAddrType)
             {
-                case 0: cboAddrType_S.SelectedIndex = 0 - 0; break;
-                case 1: cboAddrType_S.SelectedIndex = 1 - 0; break;
+                case 0: cboAddrType_S.SelectedIndex = 0; break;
+                case 1: cboAddrType_S.SelectedIndex = 1; break;
                 default: cboAddrType_S.SelectedIndex = -1; break;
             }
 
@@ -437,8 +437,8 @@ namespace IrAPI_CSharpWPFDemo
             {
                 switch (reqData.ucAddrType)
                 {
-                    case 0: cboAddrType.SelectedIndex = 0 - 0; break;
-                    case 1: cboAddrType.SelectedIndex = 1 - 0; break;
+                    case 0: cboAddrType.SelectedIndex = 0; break;
+                    case 1: cboAddrType.SelectedIndex = 1; break;
                     default: cboAddrType.SelectedIndex = -1; break;
                 }
 
@@ -806,7 +806,6 @@ namespace IrAPI_CSharpWPFDemo
         {
             int rtn = 0;
             ushort moduleIndex = (ushort)IR_API_Class.IRSearchModuleIndex.IR_712_MTCP;
-            ushort[] dataArr = new ushort[1 + 1 + 11];
 
             MessageBoxResult rtn2 = MessageBox.Show("Before pressing this button, press the \"btnSetIRCmdSummaryBuff\" button in advance in group Step 4 to update the IR cmd summary if necessary. \nThis button will write the IR command summary in the library buffer \nto the flash memory of the IR module.\nAre you sure to proceed?\n"
                 , "Warning", MessageBoxButton.YesNo, MessageBoxImage.Warning);
@@ -868,8 +867,6 @@ namespace IrAPI_CSharpWPFDemo
         {
             int rtn = 0;
             ushort moduleIndex = (ushort)IR_API_Class.IRSearchModuleIndex.IR_712_MTCP;
-            ushort[] rqstStart = new ushort[13];
-            ushort[] rqstQty = new ushort[13];
             ushort[] rtnDataArr = new ushort[13];
             string tmpStr = string.Empty;
 
@@ -944,7 +941,6 @@ namespace IrAPI_CSharpWPFDemo
         /// </summary>
         private void txtIRCmdQtyDevice1_TextChanged(object sender, TextChangedEventArgs e)
         {
-            TextBox txt = sender as TextBox;
             int devQtyTotal = 0;
             int qtyInDevice = 0;
             int devCnt = 0;

@@ -3,7 +3,6 @@ namespace IrAPI_CSharpWPFDemo
     using System;
     using System.Windows;
     using System.Windows.Controls;
-    using System.Runtime.InteropServices;
     using System.Text;
     using System.Threading;
     using IRAPI_Ns;
@@ -153,16 +152,16 @@ namespace IrAPI_CSharpWPFDemo
                     case 0:
                         for (int j = 0; j < summaryArr[2]; j++)
                         {
-                            devNameArr = UTF8Encoding.UTF8.GetBytes(deviceNameArr[i]);
-                            cmdArr = UTF8Encoding.UTF8.GetBytes(cmdNameArr[j]);
+                            devNameArr = Encoding.UTF8.GetBytes(deviceNameArr[i]);
+                            cmdArr = Encoding.UTF8.GetBytes(cmdNameArr[j]);
                             rtn = IR_API_Class.IR_SetIrDevCmdNameInBuffer((ushort)(j + 1), devNameArr, (ushort)devNameArr.Length, cmdArr, (ushort)cmdArr.Length);
                         }
                         break;
                     case 1:
                         for (int j = 0; j < summaryArr[3]; j++)
                         {
-                            devNameArr = UTF8Encoding.UTF8.GetBytes(deviceNameArr[i]);
-                            cmdArr = UTF8Encoding.UTF8.GetBytes(cmdNameArr[j + summaryArr[2]]);
+                            devNameArr = Encoding.UTF8.GetBytes(deviceNameArr[i]);
+                            cmdArr = Encoding.UTF8.GetBytes(cmdNameArr[j + summaryArr[2]]);
                             rtn = IR_API_Class.IR_SetIrDevCmdNameInBuffer((ushort)(j + summaryArr[2] + 1), devNameArr, (ushort)devNameArr.Length, cmdArr, (ushort)cmdArr.Length);
                         }
                         break;
@@ -170,8 +169,8 @@ namespace IrAPI_CSharpWPFDemo
                     case 2:
                         for (int j = 0; j < summaryArr[4]; j++)
                         {
-                            devNameArr = UTF8Encoding.UTF8.GetBytes(deviceNameArr[i]);
-                            cmdArr = UTF8Encoding.UTF8.GetBytes(cmdNameArr[j + summaryArr[2] + summaryArr[3]]);
+                            devNameArr = Encoding.UTF8.GetBytes(deviceNameArr[i]);
+                            cmdArr = Encoding.UTF8.GetBytes(cmdNameArr[j + summaryArr[2] + summaryArr[3]]);
                             rtn = IR_API_Class.IR_SetIrDevCmdNameInBuffer((ushort)(j + summaryArr[2] + summaryArr[3] + 1), devNameArr, (ushort)devNameArr.Length, cmdArr, (ushort)cmdArr.Length);
                         }
                         break;
@@ -334,7 +333,7 @@ namespace IrAPI_CSharpWPFDemo
         private void btnUDPNew_Click(object sender, RoutedEventArgs e)
         {
             serverIP = Convert.ToUInt32(txtIPConnByte0.Text) << 24 | Convert.ToUInt32(txtIPConnByte1.Text) << 16 | Convert.ToUInt32(txtIPConnByte2.Text) << 8 | Convert.ToUInt32(txtIPConnByte3.Text);
-            socketHandle = IRAPI_Ns.IR_API_Class.IR_MUDP_UDPNew(serverIP, Convert.ToByte(cboMBNetID1.Text));
+            socketHandle = IR_API_Class.IR_MUDP_UDPNew(serverIP, Convert.ToByte(cboMBNetID1.Text));
             MessageBox.Show("UDP Socket handle = " + socketHandle.ToString());
         }
 
@@ -343,20 +342,20 @@ namespace IrAPI_CSharpWPFDemo
             uint NIC_IP = 0xC0A80F7B;
             NIC_IP = (Convert.ToUInt32(txtIPNICByte0.Text) << 24 | Convert.ToUInt32(txtIPNICByte1.Text) << 16 | Convert.ToUInt32(txtIPNICByte2.Text) << 8 | Convert.ToUInt32(txtIPNICByte3.Text));
             serverIP = Convert.ToUInt32(txtIPConnByte0.Text) << 24 | Convert.ToUInt32(txtIPConnByte1.Text) << 16 | Convert.ToUInt32(txtIPConnByte2.Text) << 8 | Convert.ToUInt32(txtIPConnByte3.Text);
-            socketHandle = IRAPI_Ns.IR_API_Class.IR_MUDP_UDPNew1(NIC_IP, serverIP, Convert.ToByte(cboMBNetID1.Text));
+            socketHandle = IR_API_Class.IR_MUDP_UDPNew1(NIC_IP, serverIP, Convert.ToByte(cboMBNetID1.Text));
             MessageBox.Show("UDP Socket handle = " + socketHandle.ToString());
         }
        
         private void btnCloseUDPSocket_Click(object sender, RoutedEventArgs e)
         {
-            int rtn = IRAPI_Ns.IR_API_Class.IR_MUDP_UDPClose(socketHandle);
+            int rtn = IR_API_Class.IR_MUDP_UDPClose(socketHandle);
             MessageBox.Show("Close UDP Socket handle rtn = " + rtn.ToString());
         }
 
         private void btnChkModuleName_Click(object sender, RoutedEventArgs e)
         {
             UInt16 retVal = 0;
-            int rtn = IRAPI_Ns.IR_API_Class.IR_MUDP_ChkModuleName(socketHandle, ref retVal);
+            int rtn = IR_API_Class.IR_MUDP_ChkModuleName(socketHandle, ref retVal);
             if (retVal == (ushort)IR_API_Class.IRSearchModuleIndex.IR_712_MTCP)
             {
                 txtModuleIndex.Text = "IR-712-MTCP";
@@ -368,7 +367,7 @@ namespace IrAPI_CSharpWPFDemo
             int rtn = 0;
             IR_API_Class.BasicSetParamsMTCP getBasicParam = new IR_API_Class.BasicSetParamsMTCP();
             mbNetID = Convert.ToByte(cboMBNetID1.Text);
-            rtn = IRAPI_Ns.IR_API_Class.IR_MUDP_GetBasicSetting(socketHandle, ref getBasicParam);
+            rtn = IR_API_Class.IR_MUDP_GetBasicSetting(socketHandle, ref getBasicParam);
             if (rtn == 0)
             {
                 switch (getBasicParam.ucAddrType)
@@ -438,7 +437,7 @@ namespace IrAPI_CSharpWPFDemo
             basicSettingParams.usGapTime = Convert.ToUInt16(txtGapTime.Text);
             // The Set Options index is sent as the write action: 0 means no set, 1 means set and
             // reboot, 2 means set without reboot.
-            rtn = IRAPI_Ns.IR_API_Class.IR_MUDP_SetBasicSetting(socketHandle, basicSettingParams, (byte)cboWriteAction.SelectedIndex);
+            rtn = IR_API_Class.IR_MUDP_SetBasicSetting(socketHandle, basicSettingParams, (byte)cboWriteAction.SelectedIndex);
             if (rtn != 0)
             {
                 MessageBox.Show("Set error", "Error");
@@ -505,7 +504,7 @@ namespace IrAPI_CSharpWPFDemo
 
         private void btnReboot_Click(object sender, RoutedEventArgs e)
         {
-            int rtn = IRAPI_Ns.IR_API_Class.IR_MUDP_RebootIRModule(socketHandle);
+            int rtn = IR_API_Class.IR_MUDP_RebootIRModule(socketHandle);
             MessageBox.Show("Reboot Module return = " + rtn.ToString());
         }
 
@@ -603,8 +602,8 @@ namespace IrAPI_CSharpWPFDemo
              // The returned byte lengths decide how much of each 100-byte buffer is decoded as
              // UTF-8.
              rtn = IR_API_Class.IR_GetIrDevCmdNameInBuffer((ushort)(cboIRCmdNo2.SelectedIndex + 1), devName, (ushort)devName.Length, ref devNameByteLen, cmdName, (ushort)cmdName.Length, ref cmdNameByteLen);
-             txtIRDevNameGet.Text = UTF8Encoding.UTF8.GetString(devName, 0, devNameByteLen);
-             txtIRCmdNameGet.Text = UTF8Encoding.UTF8.GetString(cmdName, 0, cmdNameByteLen);
+             txtIRDevNameGet.Text = Encoding.UTF8.GetString(devName, 0, devNameByteLen);
+             txtIRCmdNameGet.Text = Encoding.UTF8.GetString(cmdName, 0, cmdNameByteLen);
         }
 
         private void btnSetIrDevCmdNameInBuffer_Click(object sender, RoutedEventArgs e)
@@ -612,8 +611,8 @@ namespace IrAPI_CSharpWPFDemo
             int rtn = 0;
             // The names are sent as UTF-8 bytes with an explicit byte length, so a character
             // outside ASCII takes more than one byte.
-            byte[] devName = UTF8Encoding.UTF8.GetBytes(txtIRDevNameSet.Text);
-            byte[] cmdName = UTF8Encoding.UTF8.GetBytes(txtIRCmdNameSet.Text);
+            byte[] devName = Encoding.UTF8.GetBytes(txtIRDevNameSet.Text);
+            byte[] cmdName = Encoding.UTF8.GetBytes(txtIRCmdNameSet.Text);
             rtn = IR_API_Class.IR_SetIrDevCmdNameInBuffer((ushort)(cboIRCmdNo2.SelectedIndex + 1), devName, (ushort)devName.Length, cmdName, (ushort)cmdName.Length);
         }
 
@@ -689,9 +688,9 @@ namespace IrAPI_CSharpWPFDemo
                 for (int i = 0; i < IrCmdSummaryArr[k + 2]; i++)
                 {
                     rtn = IR_API_Class.IR_GetIrDevCmdNameInBuffer(++idx, devName, (ushort)devName.Length, ref devNameByteLen, cmdName, (ushort)cmdName.Length, ref cmdNameByteLen);
-                    cboIrCmdNameArr.Items.Add(idx.ToString() + "_" + UTF8Encoding.UTF8.GetString(cmdName, 0, cmdNameByteLen));
+                    cboIrCmdNameArr.Items.Add(idx.ToString() + "_" + Encoding.UTF8.GetString(cmdName, 0, cmdNameByteLen));
                 }
-                cboDeviceName.Items.Add((k + 1).ToString() + "_" + UTF8Encoding.UTF8.GetString(devName, 0, devNameByteLen));
+                cboDeviceName.Items.Add((k + 1).ToString() + "_" + Encoding.UTF8.GetString(devName, 0, devNameByteLen));
             }
 
             if ((cboDeviceName.Items.Count != 0) && (cboIrCmdNameArr.Items.Count != 0))
@@ -761,7 +760,7 @@ namespace IrAPI_CSharpWPFDemo
         {
             ushort moduleIndex = (ushort)IR_API_Class.IRSearchModuleIndex.IR_712_MTCP;
             int idx = cboIrCmdNameArr.SelectedIndex;
-            int rtn = IRAPI_Ns.IR_API_Class.IR_ClearOneIRLrnDataInAPI((ushort)(idx + 1), moduleIndex);
+            int rtn = IR_API_Class.IR_ClearOneIRLrnDataInAPI((ushort)(idx + 1), moduleIndex);
             if (rtn != 0)
             {
                 MessageBox.Show("IR_ClearOneIRLrnDataInAPI() return error code = " + rtn.ToString(), "IR_ClearOneIRLrnDataInAPI Error");
@@ -784,7 +783,7 @@ namespace IrAPI_CSharpWPFDemo
             // Updates the library buffer from the Step 4 boxes before the module write, because
             // the module write sends the buffer's summary.
             btnSetIRCmdSummaryBuff_Click(sender,e);
-            rtn = IRAPI_Ns.IR_API_Class.IR_MUDP_SetIRCmdSummary(socketHandle, moduleIndex);
+            rtn = IR_API_Class.IR_MUDP_SetIRCmdSummary(socketHandle, moduleIndex);
             txtSetIRCmdSummaryRtn.Text = rtn.ToString();
         }
 
@@ -842,7 +841,7 @@ namespace IrAPI_CSharpWPFDemo
             ushort[] getArr = new ushort[13];
             string str = string.Empty;
 
-            rtn = IRAPI_Ns.IR_API_Class.IR_MUDP_GetIRCmdSummary(socketHandle, moduleIndex, getArr, (ushort)getArr.Length);
+            rtn = IR_API_Class.IR_MUDP_GetIRCmdSummary(socketHandle, moduleIndex, getArr, (ushort)getArr.Length);
             for (int i = 0; i < getArr.Length; i++)
             {
                 if (i == (getArr.Length - 1))

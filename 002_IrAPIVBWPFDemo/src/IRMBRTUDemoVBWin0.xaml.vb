@@ -10,13 +10,13 @@ Partial Public Class IRMBRTUDemoVBWin0
     ''' Defaults used until Open COM reads the Step 2 selections. Baud rate index 10 pairs with
     ''' 115200.
     ''' </summary>
-    Private _comPortNo As Byte = Convert.ToByte(6)
+    Private _comPortNo As Byte = 6
     Private _baudRate As UInteger = 115200
     Private _baudRateIndex As Byte = IR_API_Class.FRAME.BAUDRATE_INDEX.BRATE_115200
-    Private _databits As Byte = Convert.ToByte(8)
+    Private _databits As Byte = 8
     Private _parity As Byte = IR_API_Class.FRAME.PARITY_DEF.PARITY_NONE
-    Private _stopbitsIndex As Byte = Convert.ToByte(0)
-    Private _mbID As Byte = Convert.ToByte(1)
+    Private _stopbitsIndex As Byte = 0
+    Private _mbID As Byte = 1
 
     ''' <summary>
     ''' One bit per output channel for channels 1–6; 63 is all six together (1+2+4+8+16+32). Indexes
@@ -41,8 +41,8 @@ Partial Public Class IRMBRTUDemoVBWin0
     ''' </summary>
     Private IrCmdSummaryArr(12) As Integer
 
-    Private thDwLDIR As Object
-    Private thLDIR As Object
+    Private thDwLDIR As System.Threading.Thread
+    Private thLDIR As System.Threading.Thread
 
 
     Private Sub Window_Loaded(sender As Object, e As RoutedEventArgs)
@@ -319,9 +319,9 @@ Partial Public Class IRMBRTUDemoVBWin0
 
         Select Case cboDataBits.SelectedIndex
             Case 0
-                _databits = Convert.ToByte(8)
+                _databits = 8
             Case Else
-                _databits = Convert.ToByte(8)
+                _databits = 8
         End Select
 
         Select Case cboParity.SelectedIndex
@@ -479,9 +479,9 @@ Partial Public Class IRMBRTUDemoVBWin0
 
         Select Case cboDataBits_GS.SelectedIndex
             Case 0
-                _databits = Convert.ToByte(8)
+                _databits = 8
             Case Else
-                _databits = Convert.ToByte(8)
+                _databits = 8
         End Select
 
         Select Case cboParity_GS.SelectedIndex
@@ -907,7 +907,7 @@ Partial Public Class IRMBRTUDemoVBWin0
     Private Sub btnMRtuLrnON_Click(sender As Object, e As RoutedEventArgs) Handles btnMRtuLrnON.Click
         Dim ret As Integer
 
-        ret = IR_API_Class.IR_LrnModeSet(_comPortNo, _mbID, Convert.ToByte(1))
+        ret = IR_API_Class.IR_LrnModeSet(_comPortNo, _mbID, 1)
 
         If ret <> 0 Then
             MessageBox.Show("IR-Learn-ON failed", "Error")
@@ -931,7 +931,7 @@ Partial Public Class IRMBRTUDemoVBWin0
     Private Sub btnMRtuLrnOFF_Click(sender As Object, e As RoutedEventArgs) Handles btnMRtuLrnOFF.Click
         Dim ret As Integer
 
-        ret = IR_API_Class.IR_LrnModeSet(_comPortNo, _mbID, Convert.ToByte(0))
+        ret = IR_API_Class.IR_LrnModeSet(_comPortNo, _mbID, 0)
 
         If ret <> 0 Then
             MessageBox.Show("IR-Learn-OFF failed", "Error")
@@ -994,7 +994,7 @@ Partial Public Class IRMBRTUDemoVBWin0
 
         ' The rectangle turns red when the library buffer holds IR data for this 1-based command
         ' number, and white otherwise.
-        ret = CType(IR_API_Class.IR_ChkIrDataExistInBuffer(CType(cboIrCmdNameArr.SelectedIndex + 1, UShort)), Integer)
+        ret = IR_API_Class.IR_ChkIrDataExistInBuffer(CType(cboIrCmdNameArr.SelectedIndex + 1, UShort))
 
         If ret = 1 Then
             Rect1.Fill = New SolidColorBrush(Colors.Red)
@@ -1006,11 +1006,9 @@ Partial Public Class IRMBRTUDemoVBWin0
     Private Sub btnSetIRCmdSummary_Click(sender As Object, e As RoutedEventArgs)
         Dim ret As Integer
         Dim moduleIndex As UShort
-        Dim irCmdQtyArr() As UShort
 
         ret = 0
         moduleIndex = 1
-        ReDim irCmdQtyArr(12)   ' (0 to 12)
 
         Dim messageBoxResult As MessageBoxResult = MessageBox.Show("Before pressing this button, press the ""btnSetIRCmdSummaryBuff"" button in advance in group Step 4 to update the IR cmd summary if necessary. " & vbCrLf & "This button will write the IR command summary in the library buffer" & vbCrLf & "to the flash memory of the IR module." & vbCrLf & "Are you sure to proceed?" & vbCrLf, "Warning", System.Windows.MessageBoxButton.YesNo, System.Windows.MessageBoxImage.Exclamation)
 
@@ -1160,7 +1158,7 @@ Partial Public Class IRMBRTUDemoVBWin0
 
         ret = 0
 
-        ret = CType(IR_API_Class.IR_ChkIrDataExistInBuffer(CType(cboIrCmdNameArr.SelectedIndex + 1, UShort)), Integer)
+        ret = IR_API_Class.IR_ChkIrDataExistInBuffer(CType(cboIrCmdNameArr.SelectedIndex + 1, UShort))
 
         If ret = 1 Then
             Rect1.Fill = New SolidColorBrush(Colors.Red)

@@ -42,8 +42,8 @@ Partial Public Class IRMTCPDemoVBWin0
     ''' </summary>
     Dim IrCmdSummaryArr(12) As Integer
 
-    Dim thDwLDIR As Object
-    Dim thLDIR As Object
+    Dim thDwLDIR As Thread
+    Dim thLDIR As Thread
 
 #Region "Initialize_Sub"
 
@@ -826,8 +826,6 @@ Partial Public Class IRMTCPDemoVBWin0
         Dim retVal As Integer = 0
         Dim moduleIndex As UShort = IRSearchModuleIndex.IR_712_MTCP
         Dim cmdDevSeq As UShort() = New UShort(12) {}
-        Dim devQty As UShort() = New UShort(12) {}
-        Dim cmdQty As UShort() = New UShort(12) {}
         Dim returnStr As String = String.Empty
 
         retVal = IR_MTCP_GetIRCmdSummary(socketHandle, moduleIndex, cmdDevSeq, cmdDevSeq.Length)
@@ -854,7 +852,6 @@ Partial Public Class IRMTCPDemoVBWin0
 
         Dim retVal As Integer = 0
         Dim moduleIndex As UShort = IRSearchModuleIndex.IR_712_MTCP
-        Dim cmdDevSeqNew As UShort() = New UShort(12) {}
         Dim mbRet As MessageBoxResult
         mbRet = MessageBox.Show("Before pressing this button, press the ""btnSetIRCmdSummaryBuff"" button in advance in group Step 4 to update the IR cmd summary if necessary. " + vbCrLf +
                                 "This button will write the IR command summary in the library buffer " + vbCrLf +

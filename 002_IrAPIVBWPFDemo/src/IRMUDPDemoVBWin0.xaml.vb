@@ -31,8 +31,8 @@ Partial Public Class IRMUDPDemoVBWin0
     ''' and the name refresh read them.
     ''' </summary>
     Dim IrCmdSummaryArr(12) As Integer
-    Dim thDwLDIR
-    Dim thLDIR
+    Dim thDwLDIR As Thread
+    Dim thLDIR As Thread
 
     Private Sub IRMUDPUtilWin0_Loaded(ByVal sender As Object, ByVal e As RoutedEventArgs)
         Me.Height = 600
@@ -747,10 +747,6 @@ Partial Public Class IRMUDPDemoVBWin0
         Dim dataNum As Integer = 13
         Dim dataArr(dataNum - 1) As UShort '1st byte is the qty of device: 1~9, 2nd byte is the qty of total ir cmd: 1~512
                                         '3rd~11th bytes are the qty of cmd in the device: 1~512, not used are set to zero.
-        Dim dataArr1(dataNum - 1) As UShort '1st byte is the qty of device: 1~9, 2nd byte is the qty of total ir cmd: 1~512
-                                        '3rd~11th bytes are the qty of cmd in the device: 1~512, not used are set to zero.
-        Dim dataArr2(dataNum - 1) As UShort '1st byte is the qty of device: 1~9, 2nd byte is the qty of total ir cmd: 1~512
-                                          '3rd~11th bytes are the qty of cmd in the device: 1~512, not used are set to zero.
         Dim strMsg As String = String.Empty
 
         rtn = IR_API_Class.IR_MUDP_GetIRCmdSummary(socketHandle, moduleIndex, dataArr, dataArr.Length)
@@ -772,9 +768,6 @@ Partial Public Class IRMUDPDemoVBWin0
     Private Sub btnSetIRCmdSummary_Click(ByVal sender As Object, ByVal e As RoutedEventArgs)
         Dim rtn As Integer = 0
         Dim moduleIndex As UShort = IR_API_Class.IRSearchModuleIndex.IR_712_MTCP
-        Dim dataNum As Integer = 13
-        Dim dataArr(dataNum - 1) As UShort '1st byte is the qty of device: 1~9, 2nd byte is the qty of total ir cmd: 1~512
-                                        '3rd~11th bytes are the qty of cmd in the device: 1~512, not used are set to zero.
         Dim msgBoxRtn As MessageBoxResult
         ' Asks for confirmation because this writes to the module's flash memory.
         Dim msg As String = "Before pressing this button, press the ""btnSetIRCmdSummaryBuff"" button in advance in group Step 4 to update the IR cmd summary if necessary. " & vbCrLf & _
@@ -949,7 +942,7 @@ Partial Public Class IRMUDPDemoVBWin0
         Dim IrDataExist As Integer = 0
 
         '[In]IR cmd array = 1 because the index starts by 0
-        IrDataExist = CInt(IR_API_Class.IR_ChkIrDataExistInBuffer(cboIrCmdNameArr.SelectedIndex() + 1))
+        IrDataExist = IR_API_Class.IR_ChkIrDataExistInBuffer(cboIrCmdNameArr.SelectedIndex() + 1)
         ' 1 means data exists for that command, shown as red. Anything else is shown as white.
         If IrDataExist = 1 Then    'Red color
             Rect1.Fill = New SolidColorBrush(Colors.Red)
@@ -965,7 +958,7 @@ Partial Public Class IRMUDPDemoVBWin0
         Dim IrDataExist As Integer = 0
 
         '[In]IR cmd array = 1 because the index starts by 0
-        IrDataExist = CInt(IR_API_Class.IR_ChkIrDataExistInBuffer(cboIrCmdNameArr.SelectedIndex() + 1))
+        IrDataExist = IR_API_Class.IR_ChkIrDataExistInBuffer(cboIrCmdNameArr.SelectedIndex() + 1)
         If IrDataExist = 1 Then    'red color
             Rect1.Fill = New SolidColorBrush(Colors.Red)
         Else     'white color
