@@ -245,13 +245,13 @@ namespace IrAPI_CSharpWPFDemo
         {
             UInt32 ver;
             string s;
-            string _1, _2, _3, _4;
+            string major, minor, build, revision;
             ver = IR_API_Class.IR_GetAPIVersion();
-            _1 = ((ver >> 24) & 0xFF).ToString();
-            _2 = ((ver >> 16) & 0xFF).ToString();
-            _3 = ((ver >> 8) & 0xFF).ToString();
-            _4 = (ver & 0xFF).ToString();
-            s = _1 + "." + _2 + "." + _3 + "." + _4;
+            major = ((ver >> 24) & 0xFF).ToString();
+            minor = ((ver >> 16) & 0xFF).ToString();
+            build = ((ver >> 8) & 0xFF).ToString();
+            revision = (ver & 0xFF).ToString();
+            s = major + "." + minor + "." + build + "." + revision;
             txtAPIVer.Text = s;
         }
 
@@ -259,14 +259,14 @@ namespace IrAPI_CSharpWPFDemo
         {
             UInt32 date;
             string s;
-            string _1, _2, _3;
+            string year, month, day;
             date = IR_API_Class.IR_GetAPIDate();
             // The upper 16 bits form the first field, and each of the two lower bytes forms one
             // further field. This matches the layout the returned value is unpacked with.
-            _1 = (date >> 16).ToString();
-            _2 = ((date >> 8) & 0xFF).ToString();
-            _3 = (date & 0xFF).ToString();
-            s = _1 + "-" + _2 + "-" + _3;
+            year = (date >> 16).ToString();
+            month = ((date >> 8) & 0xFF).ToString();
+            day = (date & 0xFF).ToString();
+            s = year + "-" + month + "-" + day;
             txtAPIDate.Text = s;
         }
 
@@ -962,83 +962,83 @@ namespace IrAPI_CSharpWPFDemo
         private void txtIRCmdQtyDevice1_TextChanged(object sender, TextChangedEventArgs e)
         {
             int totalQty = 0;
-            int integer = 0;
+            int cmdQty = 0;
             int deviceQty = 0;
-            if (null == txtIRCmdQtyDevice1 || !int.TryParse(txtIRCmdQtyDevice1.Text, out integer))
+            if (null == txtIRCmdQtyDevice1 || !int.TryParse(txtIRCmdQtyDevice1.Text, out cmdQty))
             {
-                integer = 0;
+                cmdQty = 0;
             }
-            totalQty += integer;
-            if (integer > 0) deviceQty = 1;
-            if (null == txtIRCmdQtyDevice2 || !int.TryParse(txtIRCmdQtyDevice2.Text, out integer))
+            totalQty += cmdQty;
+            if (cmdQty > 0) deviceQty = 1;
+            if (null == txtIRCmdQtyDevice2 || !int.TryParse(txtIRCmdQtyDevice2.Text, out cmdQty))
             {
-                integer = 0;
+                cmdQty = 0;
             }
-            totalQty += integer;
-            if (integer > 0) deviceQty = 2;
+            totalQty += cmdQty;
+            if (cmdQty > 0) deviceQty = 2;
 
-            if (null == txtIRCmdQtyDevice3 || !int.TryParse(txtIRCmdQtyDevice3.Text, out integer))
+            if (null == txtIRCmdQtyDevice3 || !int.TryParse(txtIRCmdQtyDevice3.Text, out cmdQty))
             {
-                integer = 0;
+                cmdQty = 0;
             }
-            totalQty += integer;
-            if (integer > 0) deviceQty = 3;
+            totalQty += cmdQty;
+            if (cmdQty > 0) deviceQty = 3;
 
-            if (null == txtIRCmdQtyDevice4 || !int.TryParse(txtIRCmdQtyDevice4.Text, out integer))
+            if (null == txtIRCmdQtyDevice4 || !int.TryParse(txtIRCmdQtyDevice4.Text, out cmdQty))
             {
-                integer = 0;
+                cmdQty = 0;
             }
-            totalQty += integer;
-            if (integer > 0) deviceQty = 4;
+            totalQty += cmdQty;
+            if (cmdQty > 0) deviceQty = 4;
 
-            if (null == txtIRCmdQtyDevice5 || !int.TryParse(txtIRCmdQtyDevice5.Text, out integer))
+            if (null == txtIRCmdQtyDevice5 || !int.TryParse(txtIRCmdQtyDevice5.Text, out cmdQty))
             {
-                integer = 0;
+                cmdQty = 0;
             }
-            totalQty += integer;
-            if (integer > 0) deviceQty = 5;
+            totalQty += cmdQty;
+            if (cmdQty > 0) deviceQty = 5;
 
-            if (null == txtIRCmdQtyDevice6 || !int.TryParse(txtIRCmdQtyDevice6.Text, out integer))
+            if (null == txtIRCmdQtyDevice6 || !int.TryParse(txtIRCmdQtyDevice6.Text, out cmdQty))
             {
-                integer = 0;
+                cmdQty = 0;
             }
-            totalQty += integer;
-            if (integer > 0) deviceQty = 6;
+            totalQty += cmdQty;
+            if (cmdQty > 0) deviceQty = 6;
 
-            if (null == txtIRCmdQtyDevice7 || !int.TryParse(txtIRCmdQtyDevice7.Text, out integer))
+            if (null == txtIRCmdQtyDevice7 || !int.TryParse(txtIRCmdQtyDevice7.Text, out cmdQty))
             {
-                integer = 0;
+                cmdQty = 0;
             }
-            totalQty += integer;
-            if (integer > 0) deviceQty = 7;
+            totalQty += cmdQty;
+            if (cmdQty > 0) deviceQty = 7;
 
-            if (null == txtIRCmdQtyDevice8 || !int.TryParse(txtIRCmdQtyDevice8.Text, out integer))
+            if (null == txtIRCmdQtyDevice8 || !int.TryParse(txtIRCmdQtyDevice8.Text, out cmdQty))
             {
-                integer = 0;
+                cmdQty = 0;
             }
-            totalQty += integer;
-            if (integer > 0) deviceQty = 8;
+            totalQty += cmdQty;
+            if (cmdQty > 0) deviceQty = 8;
 
-            if (null == txtIRCmdQtyDevice9 || !int.TryParse(txtIRCmdQtyDevice9.Text, out integer))
+            if (null == txtIRCmdQtyDevice9 || !int.TryParse(txtIRCmdQtyDevice9.Text, out cmdQty))
             {
-                integer = 0;
+                cmdQty = 0;
             }
-            totalQty += integer;
-            if (integer > 0) deviceQty = 9;
+            totalQty += cmdQty;
+            if (cmdQty > 0) deviceQty = 9;
 
-            if (null == txtIRCmdQtyDevice10 || !int.TryParse(txtIRCmdQtyDevice10.Text, out integer))
+            if (null == txtIRCmdQtyDevice10 || !int.TryParse(txtIRCmdQtyDevice10.Text, out cmdQty))
             {
-                integer = 0;
+                cmdQty = 0;
             }
-            totalQty += integer;
-            if (integer > 0) deviceQty = 10;
+            totalQty += cmdQty;
+            if (cmdQty > 0) deviceQty = 10;
 
-            if (null == txtIRCmdQtyDevice11 || !int.TryParse(txtIRCmdQtyDevice11.Text, out integer))
+            if (null == txtIRCmdQtyDevice11 || !int.TryParse(txtIRCmdQtyDevice11.Text, out cmdQty))
             {
-                integer = 0;
+                cmdQty = 0;
             }
-            totalQty += integer;
-            if (integer > 0) deviceQty = 11;
+            totalQty += cmdQty;
+            if (cmdQty > 0) deviceQty = 11;
 
             txtIRCmdQtyTotal.Text = totalQty.ToString();
             txtDeviceQty.Text = deviceQty.ToString();

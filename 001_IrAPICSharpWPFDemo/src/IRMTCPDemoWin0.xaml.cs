@@ -257,17 +257,17 @@ namespace IrAPI_CSharpWPFDemo
         private void btnSearchModule_Click(object sender, RoutedEventArgs e)
         {
             moduleCnt = 0;
-            uint serverIP = 0xC0A801FC;          //192.168.1.252
+            uint nicIP = 0xC0A801FC;          //192.168.1.252
 
 
             // The value built from the NIC text boxes replaces the literal above; uint.Parse
             // throws on empty or non-numeric input.
-            serverIP = (uint.Parse(txtIPNICByte0.Text) << 24)
+            nicIP = (uint.Parse(txtIPNICByte0.Text) << 24)
                         | (uint.Parse(txtIPNICByte1.Text) << 16)
                         | (uint.Parse(txtIPNICByte2.Text) << 8)
                         | uint.Parse(txtIPNICByte3.Text);
 
-            IR_API_Class.IR_EthSearchModules(serverIP, ref moduleCnt, 500);
+            IR_API_Class.IR_EthSearchModules(nicIP, ref moduleCnt, 500);
             MessageBox.Show("Number of IR modules = " + moduleCnt.ToString());
         }
 
@@ -382,13 +382,13 @@ namespace IrAPI_CSharpWPFDemo
 
         private void btnTCPNew1_Click(object sender, RoutedEventArgs e)
         {
-            uint serverIP = 0xC0A801FC;          //192.168.1.252, default for searching IR module from IR factory, 
-            serverIP = (uint.Parse(txtIPNICByte0.Text) << 24)
+            uint nicIP = 0xC0A801FC;          //192.168.1.252, default for searching IR module from IR factory, 
+            nicIP = (uint.Parse(txtIPNICByte0.Text) << 24)
                         | (uint.Parse(txtIPNICByte1.Text) << 16)
                         | (uint.Parse(txtIPNICByte2.Text) << 8)
                         | uint.Parse(txtIPNICByte3.Text);
 
-            socketHandle = IR_API_Class.IR_MTCP_TCPNew1(serverIP);
+            socketHandle = IR_API_Class.IR_MTCP_TCPNew1(nicIP);
             MessageBox.Show("Socket handle = " + socketHandle.ToString());
         }
 
@@ -656,12 +656,12 @@ namespace IrAPI_CSharpWPFDemo
             int rtn = 0;
             byte[] deviceBuff = new byte[100];
             byte[] cmdBuff = new byte[100];
-            ushort deviceBuffLen1 = 0;
-            ushort cmdBuffLen1 = 0;
+            ushort deviceBuffLen = 0;
+            ushort cmdBuffLen = 0;
 
-            rtn = IR_API_Class.IR_GetIrDevCmdNameInBuffer((ushort)(cboIRCmdNo2.SelectedIndex + 1), deviceBuff, (ushort)(deviceBuff.Length), ref deviceBuffLen1, cmdBuff, (ushort)cmdBuff.Length, ref cmdBuffLen1);
-            txtIRDevNameGet.Text = Encoding.UTF8.GetString(deviceBuff, 0, deviceBuffLen1);
-            txtIRCmdNameGet.Text = Encoding.UTF8.GetString(cmdBuff, 0, cmdBuffLen1);
+            rtn = IR_API_Class.IR_GetIrDevCmdNameInBuffer((ushort)(cboIRCmdNo2.SelectedIndex + 1), deviceBuff, (ushort)(deviceBuff.Length), ref deviceBuffLen, cmdBuff, (ushort)cmdBuff.Length, ref cmdBuffLen);
+            txtIRDevNameGet.Text = Encoding.UTF8.GetString(deviceBuff, 0, deviceBuffLen);
+            txtIRCmdNameGet.Text = Encoding.UTF8.GetString(cmdBuff, 0, cmdBuffLen);
         }
 
         private void btnSetIrDevCmdNameInBuffer_Click(object sender, RoutedEventArgs e)
@@ -713,9 +713,9 @@ namespace IrAPI_CSharpWPFDemo
             int rtn = 0;
             byte[] deviceBuff = new byte[100];
             byte[] cmdBuff = new byte[100];
-            ushort deviceBuffLen1 = 0;
-            ushort cmdBuffLen1 = 0;
-            ushort grobalDevCmdIdx = 0;
+            ushort deviceBuffLen = 0;
+            ushort cmdBuffLen = 0;
+            ushort globalDevCmdIdx = 0;
 
             btnGetIRCmdSummaryBuff_Click(sender, e);
 
@@ -727,14 +727,14 @@ namespace IrAPI_CSharpWPFDemo
                 // Command names are read with a running 1-based index across all devices; the
                 // device name taken after the inner loop comes from that device's last command. A
                 // device with zero commands therefore shows no name.
-                deviceBuffLen1 = 0;
+                deviceBuffLen = 0;
                 for (int j = 0; j < IrCmdSummaryArr[i + 2]; j++)
                 {
-                    rtn = IR_API_Class.IR_GetIrDevCmdNameInBuffer(++grobalDevCmdIdx, deviceBuff, (ushort)(deviceBuff.Length), ref deviceBuffLen1, cmdBuff, (ushort)cmdBuff.Length, ref cmdBuffLen1);
-                    cboIrCmdNameArr.Items.Add(grobalDevCmdIdx.ToString() + "_" + Encoding.UTF8.GetString(cmdBuff, 0, cmdBuffLen1));
+                    rtn = IR_API_Class.IR_GetIrDevCmdNameInBuffer(++globalDevCmdIdx, deviceBuff, (ushort)(deviceBuff.Length), ref deviceBuffLen, cmdBuff, (ushort)cmdBuff.Length, ref cmdBuffLen);
+                    cboIrCmdNameArr.Items.Add(globalDevCmdIdx.ToString() + "_" + Encoding.UTF8.GetString(cmdBuff, 0, cmdBuffLen));
                 }
 
-                cboDeviceName.Items.Add((i + 1).ToString() + "_" + Encoding.UTF8.GetString(deviceBuff, 0, deviceBuffLen1));
+                cboDeviceName.Items.Add((i + 1).ToString() + "_" + Encoding.UTF8.GetString(deviceBuff, 0, deviceBuffLen));
             }
 
             if (cboDeviceName.Items.Count != 0 && cboIrCmdNameArr.Items.Count != 0)
@@ -807,9 +807,9 @@ namespace IrAPI_CSharpWPFDemo
             int rtn = 0;
             ushort moduleIndex = (ushort)IR_API_Class.IRSearchModuleIndex.IR_712_MTCP;
 
-            MessageBoxResult rtn2 = MessageBox.Show("Before pressing this button, press the \"btnSetIRCmdSummaryBuff\" button in advance in group Step 4 to update the IR cmd summary if necessary. \nThis button will write the IR command summary in the library buffer \nto the flash memory of the IR module.\nAre you sure to proceed?\n"
+            MessageBoxResult result = MessageBox.Show("Before pressing this button, press the \"btnSetIRCmdSummaryBuff\" button in advance in group Step 4 to update the IR cmd summary if necessary. \nThis button will write the IR command summary in the library buffer \nto the flash memory of the IR module.\nAre you sure to proceed?\n"
                 , "Warning", MessageBoxButton.YesNo, MessageBoxImage.Warning);
-            if (rtn2 == MessageBoxResult.No) return;
+            if (result == MessageBoxResult.No) return;
 
             // The summary buffer is rebuilt from the text boxes first, so the module flash
             // receives what the Step 4 boxes show.

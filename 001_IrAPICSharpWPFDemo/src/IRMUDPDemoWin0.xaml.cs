@@ -189,15 +189,15 @@ namespace IrAPI_CSharpWPFDemo
 
         private void btnGetInterfaces_Click(object sender, RoutedEventArgs e)
         {
-            int rtn = 0;
-            IR_API_Class.IR_ChkNIC(ref rtn);
-            MessageBox.Show("Number of NICs = " + rtn.ToString(), "Check NIC");
+            int nicCount = 0;
+            IR_API_Class.IR_ChkNIC(ref nicCount);
+            MessageBox.Show("Number of NICs = " + nicCount.ToString(), "Check NIC");
             byte[] nicDescrip = new byte[133];
             int DescripLen = 0;
             uint IPAddr = 0;
             // The loop stops at the first adapter the user confirms, and fills the NIC IP boxes
             // that search and the NIC-bound socket use.
-            for (int i = 0; i < rtn; i++)
+            for (int i = 0; i < nicCount; i++)
             {
                 IR_API_Class.IR_GetNICInfo((byte)i, nicDescrip, nicDescrip.Length, ref DescripLen, ref IPAddr);
                 byte byte0, byte1, byte2, byte3;
@@ -354,9 +354,9 @@ namespace IrAPI_CSharpWPFDemo
 
         private void btnChkModuleName_Click(object sender, RoutedEventArgs e)
         {
-            UInt16 retVal = 0;
-            int rtn = IR_API_Class.IR_MUDP_ChkModuleName(socketHandle, ref retVal);
-            if (retVal == (ushort)IR_API_Class.IRSearchModuleIndex.IR_712_MTCP)
+            UInt16 modName = 0;
+            int rtn = IR_API_Class.IR_MUDP_ChkModuleName(socketHandle, ref modName);
+            if (modName == (ushort)IR_API_Class.IRSearchModuleIndex.IR_712_MTCP)
             {
                 txtModuleIndex.Text = "IR-712-MTCP";
             }
@@ -720,12 +720,12 @@ namespace IrAPI_CSharpWPFDemo
 
         private void btnIsLearnOK_Click(object sender, RoutedEventArgs e)
         {
-            UInt16 retVal = 0;
+            UInt16 learnOK = 0;
             // The receive timeout is in milliseconds, taken from the box. Convert.ToInt32 throws
             // if the text is not numeric.
-            int rtn = IR_API_Class.IR_MUDP_IsIRLearnOK(socketHandle, ref retVal, Convert.ToInt32(txtRecvTout.Text));
+            int rtn = IR_API_Class.IR_MUDP_IsIRLearnOK(socketHandle, ref learnOK, Convert.ToInt32(txtRecvTout.Text));
             txtIsLrnOKRtn.Text = rtn.ToString();
-            MessageBox.Show("Is IR-Learning OK? => " + ((retVal == 1) ? "OK" : "Not OK"), "Is IR learning OK?");
+            MessageBox.Show("Is IR-Learning OK? => " + ((learnOK == 1) ? "OK" : "Not OK"), "Is IR learning OK?");
         }
 
         private void btnGetIRCmdAfterLrn_Click(object sender, RoutedEventArgs e)

@@ -699,12 +699,12 @@ Partial Public Class IRMBRTUDemoVBWin0
     ''' </summary>
     Private Sub txtIRCmdQtyDevice1_TextChanged(sender As Object, e As TextChangedEventArgs)
 
-        Dim Qty0 As Integer
+        Dim QtyTotal As Integer
         Dim Qty As Integer
         Dim devQty As Integer
         Dim flag As Boolean
 
-        Qty0 = 0
+        QtyTotal = 0
         Qty = 0
         devQty = 0
 
@@ -718,7 +718,7 @@ Partial Public Class IRMBRTUDemoVBWin0
             Qty = 0
         End If
 
-        Qty0 = Qty0 + Qty
+        QtyTotal = QtyTotal + Qty
         ' The summary is positional, so the device count is the last box above zero, and a zero
         ' box in the middle still counts as a device.
         If Qty > 0 Then devQty = 1
@@ -734,7 +734,7 @@ Partial Public Class IRMBRTUDemoVBWin0
             Qty = 0
         End If
 
-        Qty0 = Qty0 + Qty
+        QtyTotal = QtyTotal + Qty
         If Qty > 0 Then devQty = 2
 
         If txtIRCmdQtyDevice3 Is Nothing Then
@@ -747,7 +747,7 @@ Partial Public Class IRMBRTUDemoVBWin0
             Qty = 0
         End If
 
-        Qty0 = Qty0 + Qty
+        QtyTotal = QtyTotal + Qty
         If Qty > 0 Then devQty = 3
 
         If txtIRCmdQtyDevice4 Is Nothing Then
@@ -760,7 +760,7 @@ Partial Public Class IRMBRTUDemoVBWin0
             Qty = 0
         End If
 
-        Qty0 = Qty0 + Qty
+        QtyTotal = QtyTotal + Qty
         If Qty > 0 Then devQty = 4
 
         If txtIRCmdQtyDevice5 Is Nothing Then
@@ -773,7 +773,7 @@ Partial Public Class IRMBRTUDemoVBWin0
             Qty = 0
         End If
 
-        Qty0 = Qty0 + Qty
+        QtyTotal = QtyTotal + Qty
         If Qty > 0 Then devQty = 5
 
         If txtIRCmdQtyDevice6 Is Nothing Then
@@ -786,7 +786,7 @@ Partial Public Class IRMBRTUDemoVBWin0
             Qty = 0
         End If
 
-        Qty0 = Qty0 + Qty
+        QtyTotal = QtyTotal + Qty
         If Qty > 0 Then devQty = 6
 
         If txtIRCmdQtyDevice7 Is Nothing Then
@@ -799,7 +799,7 @@ Partial Public Class IRMBRTUDemoVBWin0
             Qty = 0
         End If
 
-        Qty0 = Qty0 + Qty
+        QtyTotal = QtyTotal + Qty
         If Qty > 0 Then devQty = 7
 
         If txtIRCmdQtyDevice8 Is Nothing Then
@@ -812,7 +812,7 @@ Partial Public Class IRMBRTUDemoVBWin0
             Qty = 0
         End If
 
-        Qty0 = Qty0 + Qty
+        QtyTotal = QtyTotal + Qty
         If Qty > 0 Then devQty = 8
 
         If txtIRCmdQtyDevice9 Is Nothing Then
@@ -825,7 +825,7 @@ Partial Public Class IRMBRTUDemoVBWin0
             Qty = 0
         End If
 
-        Qty0 = Qty0 + Qty
+        QtyTotal = QtyTotal + Qty
         If Qty > 0 Then devQty = 9
 
         If txtIRCmdQtyDevice10 Is Nothing Then
@@ -838,7 +838,7 @@ Partial Public Class IRMBRTUDemoVBWin0
             Qty = 0
         End If
 
-        Qty0 = Qty0 + Qty
+        QtyTotal = QtyTotal + Qty
         If Qty > 0 Then devQty = 10
 
         If txtIRCmdQtyDevice11 Is Nothing Then
@@ -851,10 +851,10 @@ Partial Public Class IRMBRTUDemoVBWin0
             Qty = 0
         End If
 
-        Qty0 = Qty0 + Qty
+        QtyTotal = QtyTotal + Qty
         If Qty > 0 Then devQty = 11
 
-        txtIRCmdQtyTotal.Text = Qty0.ToString
+        txtIRCmdQtyTotal.Text = QtyTotal.ToString
         txtDeviceQty.Text = devQty.ToString
 
     End Sub

@@ -130,14 +130,14 @@ Partial Public Class IRMUDPDemoVBWin0
         ' indexes 2 to 12 the count for each of the 11 devices. Slots that are not set stay 0.
         Dim dataArr(dataNum - 1) As UShort '1st byte is the qty of device: 1~9, 2nd byte is the qty of total ir cmd: 1~512
                                         '3rd~11th bytes are the qty of cmd in the device: 1~512, not used are set to zero.
-        Dim d1 As UShort = 3
-        Dim d2 As UShort = 6
+        Dim devQty As UShort = 3
+        Dim cmdTotalQty As UShort = 6
         'TV
-        dataArr(0) = d1
-        dataArr(1) = d2
+        dataArr(0) = devQty
+        dataArr(1) = cmdTotalQty
         dataArr(2) = 1
-        IrCmdSummaryArr(0) = d1
-        IrCmdSummaryArr(1) = d2
+        IrCmdSummaryArr(0) = devQty
+        IrCmdSummaryArr(1) = cmdTotalQty
         IrCmdSummaryArr(2) = 1
 
         'Audio
@@ -232,15 +232,15 @@ Partial Public Class IRMUDPDemoVBWin0
 
     Private Sub btnSearchModule_Click(ByVal sender As Object, ByVal e As RoutedEventArgs)
         moduleCnt = 0
-        Dim socketIP As UInteger = &HC0A80F7CUI    '"192.168.15.124"
+        Dim nicIP As UInteger = &HC0A80F7CUI    '"192.168.15.124"
         ' Each box must hold 0 to 255. An empty box makes UInt32.Parse throw, and a larger value
         ' spills into the neighbouring octet after the shift.
-        socketIP = (((UInt32.Parse(txtIPNICByte0.Text)) << 24) Or
+        nicIP = (((UInt32.Parse(txtIPNICByte0.Text)) << 24) Or
                     ((UInt32.Parse(txtIPNICByte1.Text)) << 16) Or
                     ((UInt32.Parse(txtIPNICByte2.Text)) << 8) Or
                     (UInt32.Parse(txtIPNICByte3.Text)))
         Dim delay As UInt32 = 500
-        IR_API_Class.IR_EthSearchModules(socketIP, moduleCnt, delay)
+        IR_API_Class.IR_EthSearchModules(nicIP, moduleCnt, delay)
         MessageBox.Show("Number of IR modules = " & moduleCnt.ToString())
     End Sub
 
@@ -258,13 +258,13 @@ Partial Public Class IRMUDPDemoVBWin0
             MessageBox.Show("Number of IR modules = " & moduleCnt.ToString(), "Error", MessageBoxButton.OK, MessageBoxImage.Error)
             Return
         End If
-        Dim date_EthRespSearch As IR_API_Class.SearchRespEth = New IR_API_Class.SearchRespEth
-        IR_API_Class.IR_EthGetSearchModuleInfo(moduleIndex, date_EthRespSearch)
+        Dim data_EthRespSearch As IR_API_Class.SearchRespEth = New IR_API_Class.SearchRespEth
+        IR_API_Class.IR_EthGetSearchModuleInfo(moduleIndex, data_EthRespSearch)
         ' IR_712_MTCP (33) is the module code also tested by the name check and passed as the
         ' module index to the summary calls.
-        txtModuleName_S.Text = If(date_EthRespSearch.ucModIndex = IR_API_Class.IRSearchModuleIndex.IR_712_MTCP, "IR-712-MTCP", "???")
+        txtModuleName_S.Text = If(data_EthRespSearch.ucModIndex = IR_API_Class.IRSearchModuleIndex.IR_712_MTCP, "IR-712-MTCP", "???")
 
-        Select Case date_EthRespSearch.ucAddrType
+        Select Case data_EthRespSearch.ucAddrType
             Case 0
                 cboAddrType_S.SelectedIndex = 0
             Case 1
@@ -274,45 +274,45 @@ Partial Public Class IRMUDPDemoVBWin0
         End Select
 
         'IP Address
-        txtIPByte0_S.Text = ((date_EthRespSearch.ulIPAddr >> 24) Mod 256).ToString()
-        txtIPByte1_S.Text = ((date_EthRespSearch.ulIPAddr >> 16) Mod 256).ToString()
-        txtIPByte2_S.Text = ((date_EthRespSearch.ulIPAddr >> 8) Mod 256).ToString()
-        txtIPByte3_S.Text = ((date_EthRespSearch.ulIPAddr) Mod 256).ToString()
+        txtIPByte0_S.Text = ((data_EthRespSearch.ulIPAddr >> 24) Mod 256).ToString()
+        txtIPByte1_S.Text = ((data_EthRespSearch.ulIPAddr >> 16) Mod 256).ToString()
+        txtIPByte2_S.Text = ((data_EthRespSearch.ulIPAddr >> 8) Mod 256).ToString()
+        txtIPByte3_S.Text = ((data_EthRespSearch.ulIPAddr) Mod 256).ToString()
 
         'Set IR Module IP in Step2 
-        txtIPConnByte0.Text = ((date_EthRespSearch.ulIPAddr >> 24) Mod 256).ToString()
-        txtIPConnByte1.Text = ((date_EthRespSearch.ulIPAddr >> 16) Mod 256).ToString()
-        txtIPConnByte2.Text = ((date_EthRespSearch.ulIPAddr >> 8) Mod 256).ToString()
-        txtIPConnByte3.Text = ((date_EthRespSearch.ulIPAddr) Mod 256).ToString()
+        txtIPConnByte0.Text = ((data_EthRespSearch.ulIPAddr >> 24) Mod 256).ToString()
+        txtIPConnByte1.Text = ((data_EthRespSearch.ulIPAddr >> 16) Mod 256).ToString()
+        txtIPConnByte2.Text = ((data_EthRespSearch.ulIPAddr >> 8) Mod 256).ToString()
+        txtIPConnByte3.Text = ((data_EthRespSearch.ulIPAddr) Mod 256).ToString()
 
         'Mask
-        txtMaskByte0_S.Text = ((date_EthRespSearch.ulMaskAddr >> 24) Mod 256).ToString()
-        txtMaskByte1_S.Text = ((date_EthRespSearch.ulMaskAddr >> 16) Mod 256).ToString()
-        txtMaskByte2_S.Text = ((date_EthRespSearch.ulMaskAddr >> 8) Mod 256).ToString()
-        txtMaskByte3_S.Text = ((date_EthRespSearch.ulMaskAddr) Mod 256).ToString()
+        txtMaskByte0_S.Text = ((data_EthRespSearch.ulMaskAddr >> 24) Mod 256).ToString()
+        txtMaskByte1_S.Text = ((data_EthRespSearch.ulMaskAddr >> 16) Mod 256).ToString()
+        txtMaskByte2_S.Text = ((data_EthRespSearch.ulMaskAddr >> 8) Mod 256).ToString()
+        txtMaskByte3_S.Text = ((data_EthRespSearch.ulMaskAddr) Mod 256).ToString()
 
         'Gate Way
-        txtGWByte0_S.Text = ((date_EthRespSearch.ulGWAddr >> 24) Mod 256).ToString()
-        txtGWByte1_S.Text = ((date_EthRespSearch.ulGWAddr >> 16) Mod 256).ToString()
-        txtGWByte2_S.Text = ((date_EthRespSearch.ulGWAddr >> 8) Mod 256).ToString()
-        txtGWByte3_S.Text = ((date_EthRespSearch.ulGWAddr) Mod 256).ToString()
+        txtGWByte0_S.Text = ((data_EthRespSearch.ulGWAddr >> 24) Mod 256).ToString()
+        txtGWByte1_S.Text = ((data_EthRespSearch.ulGWAddr >> 16) Mod 256).ToString()
+        txtGWByte2_S.Text = ((data_EthRespSearch.ulGWAddr >> 8) Mod 256).ToString()
+        txtGWByte3_S.Text = ((data_EthRespSearch.ulGWAddr) Mod 256).ToString()
 
         ' ucNetID maps to index ID - 1. An ID of 0 gives index -1, which leaves no selection.
-        cboMBNetID_S.SelectedIndex = date_EthRespSearch.ucNetID - 1
-        cboMBNetID1.SelectedIndex = date_EthRespSearch.ucNetID - 1
-        txtIdleTOut_S.Text = date_EthRespSearch.ulIdleTOut.ToString()
+        cboMBNetID_S.SelectedIndex = data_EthRespSearch.ucNetID - 1
+        cboMBNetID1.SelectedIndex = data_EthRespSearch.ucNetID - 1
+        txtIdleTOut_S.Text = data_EthRespSearch.ulIdleTOut.ToString()
 
         ' Firmware is packed as three bytes, major to minor, so 0x010203 is shown as "1.2.3".
-        txtFwVer_S.Text() = ((date_EthRespSearch.ulFwVer >> 16) Mod 256).ToString() + "." + ((date_EthRespSearch.ulFwVer >> 8) Mod 256).ToString() + "." + ((date_EthRespSearch.ulFwVer) Mod 256).ToString()
-        cboHwMode_S.SelectedIndex = If(date_EthRespSearch.ucHwMode = 0, 0, 1)
+        txtFwVer_S.Text() = ((data_EthRespSearch.ulFwVer >> 16) Mod 256).ToString() + "." + ((data_EthRespSearch.ulFwVer >> 8) Mod 256).ToString() + "." + ((data_EthRespSearch.ulFwVer) Mod 256).ToString()
+        cboHwMode_S.SelectedIndex = If(data_EthRespSearch.ucHwMode = 0, 0, 1)
         ' The MAC sits in the low 48 bits, first byte in bits 40 to 47. "x2" gives two lowercase
         ' hex digits per byte.
-        txtMACByte0_S.Text = Convert.ToByte(((date_EthRespSearch.dwlMacAddr >> 40) Mod 256)).ToString("x2")
-        txtMACByte1_S.Text = Convert.ToByte(((date_EthRespSearch.dwlMacAddr >> 32) Mod 256)).ToString("x2")
-        txtMACByte2_S.Text = Convert.ToByte(((date_EthRespSearch.dwlMacAddr >> 24) Mod 256)).ToString("x2")
-        txtMACByte3_S.Text = Convert.ToByte(((date_EthRespSearch.dwlMacAddr >> 16) Mod 256)).ToString("x2")
-        txtMACByte4_S.Text = Convert.ToByte(((date_EthRespSearch.dwlMacAddr >> 8) Mod 256)).ToString("x2")
-        txtMACByte5_S.Text = Convert.ToByte(((date_EthRespSearch.dwlMacAddr) Mod 256)).ToString("x2")
+        txtMACByte0_S.Text = Convert.ToByte(((data_EthRespSearch.dwlMacAddr >> 40) Mod 256)).ToString("x2")
+        txtMACByte1_S.Text = Convert.ToByte(((data_EthRespSearch.dwlMacAddr >> 32) Mod 256)).ToString("x2")
+        txtMACByte2_S.Text = Convert.ToByte(((data_EthRespSearch.dwlMacAddr >> 24) Mod 256)).ToString("x2")
+        txtMACByte3_S.Text = Convert.ToByte(((data_EthRespSearch.dwlMacAddr >> 16) Mod 256)).ToString("x2")
+        txtMACByte4_S.Text = Convert.ToByte(((data_EthRespSearch.dwlMacAddr >> 8) Mod 256)).ToString("x2")
+        txtMACByte5_S.Text = Convert.ToByte(((data_EthRespSearch.dwlMacAddr) Mod 256)).ToString("x2")
     End Sub
 
     Private Sub btnClearInfoCtrls_Click(ByVal sender As Object, ByVal e As RoutedEventArgs)
@@ -429,7 +429,7 @@ Partial Public Class IRMUDPDemoVBWin0
 
     Private Sub btnMUDPSetBasicSettings_Click(ByVal sender As Object, ByVal e As RoutedEventArgs)
         Dim rtn As Integer = 0
-        Dim d As UInteger = 0
+        Dim addr As UInteger = 0
 
         If cboWriteAction.SelectedIndex = -1 Then
             MessageBox.Show("Please select ""Set Options"" combobox first!", "Warning", MessageBoxButton.OK, MessageBoxImage.Warning)
@@ -441,25 +441,25 @@ Partial Public Class IRMUDPDemoVBWin0
         settingData.ucAddrType = cboAddrType.SelectedIndex
 
         'Set IP Address
-        d = ((UInt32.Parse(txtIPByte0.Text)) << 24) Or
+        addr = ((UInt32.Parse(txtIPByte0.Text)) << 24) Or
             ((UInt32.Parse(txtIPByte1.Text)) << 16) Or
             ((UInt32.Parse(txtIPByte2.Text)) << 8) Or
             (UInt32.Parse(txtIPByte3.Text))
-        settingData.ulIPAddr = d
+        settingData.ulIPAddr = addr
 
         'Set SubMask
-        d = ((UInt32.Parse(txtMaskByte0.Text) << 24) Or
+        addr = ((UInt32.Parse(txtMaskByte0.Text) << 24) Or
             ((UInt32.Parse(txtMaskByte1.Text)) << 16) Or
             (UInt32.Parse(txtMaskByte2.Text) << 8) Or
             (UInt32.Parse(txtMaskByte3.Text)))
-        settingData.ulMaskAddr = d
+        settingData.ulMaskAddr = addr
 
         'Set Gateway
-        d = ((UInt32.Parse(txtGWByte0.Text)) << 24) Or
+        addr = ((UInt32.Parse(txtGWByte0.Text)) << 24) Or
             ((UInt32.Parse(txtGWByte1.Text)) << 16) Or
             ((UInt32.Parse(txtGWByte2.Text)) << 8) Or
             (UInt32.Parse(txtGWByte3.Text))
-        settingData.ulGWAddr = d
+        settingData.ulGWAddr = addr
 
         ' Reverses the combo mapping: index 0 is written as Net ID 1.
         settingData.ucNetID = cboMBNetID.SelectedIndex + 1
@@ -652,7 +652,7 @@ Partial Public Class IRMUDPDemoVBWin0
         Dim cmdName(99) As Byte
         Dim devNameLen As UShort = 0
         Dim cmdNameLen As UShort = 0
-        Dim IrCmdTotalQty As UShort = 0
+        Dim IrCmdNo As UShort = 0
 
         'Get total no. of device and total qty. of ir cmd.
         btnGetIRCmdSummaryBuff_Click(sender, e)
@@ -665,9 +665,9 @@ Partial Public Class IRMUDPDemoVBWin0
         For i As Integer = 0 To (IrCmdSummaryArr(0) - 1)
             devNameLen = 0
             For j As Integer = 0 To (IrCmdSummaryArr(i + 2) - 1)
-                IrCmdTotalQty += 1
-                rtn = IR_API_Class.IR_GetIrDevCmdNameInBuffer(IrCmdTotalQty, devName, devName.Length, devNameLen, cmdName, cmdName.Length, cmdNameLen)
-                cboIrCmdNameArr.Items.Add(IrCmdTotalQty.ToString() + "_" + System.Text.Encoding.UTF8.GetString(cmdName, 0, cmdNameLen))
+                IrCmdNo += 1
+                rtn = IR_API_Class.IR_GetIrDevCmdNameInBuffer(IrCmdNo, devName, devName.Length, devNameLen, cmdName, cmdName.Length, cmdNameLen)
+                cboIrCmdNameArr.Items.Add(IrCmdNo.ToString() + "_" + System.Text.Encoding.UTF8.GetString(cmdName, 0, cmdNameLen))
             Next
             cboDeviceName.Items.Add((i + 1).ToString() + "_" + System.Text.Encoding.UTF8.GetString(devName, 0, devNameLen))
         Next
