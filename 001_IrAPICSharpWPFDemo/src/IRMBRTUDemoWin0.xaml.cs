@@ -126,7 +126,7 @@ namespace IrAPI_CSharpWPFDemo
             cboStopBits_GS.SelectedIndex = 0;
 
             cboMBNetID2.Items.Clear();
-            cboMBNetID2.Items.Clear();
+            cboMBNetID2_GS.Items.Clear();
             // Modbus slave IDs 1 to 247. The selected index is therefore always the ID - 1, which
             // the basic-settings code relies on.
             for (int i = 1; i < 248; i++)

@@ -117,7 +117,7 @@ Partial Public Class IRMBRTUDemoVBWin0
 
         cboMBNetID2.Items.Clear()
 
-        cboMBNetID2.Items.Clear()
+        cboMBNetID2_GS.Items.Clear()
 
         For i = 1 To 247
             cboMBNetID2.Items.Add(i.ToString)
